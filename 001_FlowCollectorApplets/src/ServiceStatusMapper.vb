@@ -1,0 +1,58 @@
+Imports System.ServiceProcess
+Imports FlowCollector.Applets.My
+
+''' <summary>
+'''  Текстовое представление статуса службы.
+''' </summary>
+Friend NotInheritable Class ServiceStatusMapper
+
+   ''' <summary>
+   ''' Each named service state maps to its own localized resource string.
+   ''' </summary>
+   Public Shared Function GetStatusText(ByVal status As ServiceProcess.ServiceControllerStatus)
+
+      Dim value As String = String.Empty
+
+      Select Case status
+
+         Case ServiceProcess.ServiceControllerStatus.Stopped
+
+            value = PropertyTranslate.SCSTATUS_Stopped
+
+         Case ServiceProcess.ServiceControllerStatus.StopPending
+
+            value = PropertyTranslate.SCSTATUS_StopPending
+
+         Case ServiceProcess.ServiceControllerStatus.Running
+
+            value = PropertyTranslate.SCSTATUS_Running
+
+         Case ServiceProcess.ServiceControllerStatus.StartPending
+
+            value = PropertyTranslate.SCSTATUS_StartPending
+
+         Case ServiceProcess.ServiceControllerStatus.Paused
+
+            value = PropertyTranslate.SCSTATUS_Paused
+
+         Case ServiceProcess.ServiceControllerStatus.PausePending
+
+            value = PropertyTranslate.SCSTATUS_PausePending
+
+         Case ServiceProcess.ServiceControllerStatus.ContinuePending
+
+            value = PropertyTranslate.SCSTATUS_ContinuePending
+
+         ' Catches any value outside the seven named states, such as an integer cast to the enum,
+         ' so callers always get a display text instead of an empty string.
+         Case Else
+
+            value = PropertyTranslate.SCSTATUS_Other
+
+      End Select
+
+      Return value
+
+   End Function
+
+End Class

@@ -1,0 +1,38 @@
+Public Class frmExporterEdit
+
+    Private Sub KeyPressCapturer(ByVal sender As System.Object, _
+        ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCode.KeyPress
+
+        ' Digits and uppercase A to Z pass; lowercase letters sort above "Z" and are blocked.
+        If Asc(e.KeyChar) < &H30 OrElse Asc(e.KeyChar) > &H39 Then
+            If e.KeyChar > "Z" OrElse e.KeyChar < "A" Then
+                e.Handled = &H1
+            End If
+        End If
+
+        ' Runs after the block so that backspace and the separators below are allowed again.
+        If Asc(e.KeyChar) = &H8 Then
+            e.Handled = &H0
+        End If
+
+        If e.KeyChar = "." OrElse e.KeyChar = ":" Then
+            e.Handled = &H0
+        End If
+
+    End Sub
+
+
+    Private Sub ShowPortLabel(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        txtCode.SelectAll()
+
+    End Sub
+
+    Private Sub txtCode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtCode.TextChanged
+
+        Dim dummy As System.Net.IPAddress = System.Net.IPAddress.Any
+
+        cmdOK.Enabled = System.Net.IPAddress.TryParse(txtCode.Text, dummy)
+
+    End Sub
+End Class

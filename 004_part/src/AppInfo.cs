@@ -1,0 +1,80 @@
+using System.Globalization;
+using System.Resources;
+
+[System.Diagnostics.DebuggerNonUserCode]
+[System.CodeDom.Compiler.GeneratedCode("System.Resources.Tools.StronglyTypedResourceBuilder", "4.0.0.0")]
+internal sealed class AppInfo
+{
+    private static ResourceManager resourceMan;
+    private static CultureInfo resourceCulture;
+
+    internal static ResourceManager GetResourceManager()
+    {
+        if (object.ReferenceEquals(resourceMan, null))
+        {
+            ResourceManager temp = new ResourceManager("FlowCollector.Properties.AppInfo", typeof(AppInfo).Assembly);
+            resourceMan = temp;
+        }
+        return resourceMan;
+    }
+
+    internal static CultureInfo GetCulture()
+    {
+        return resourceCulture;
+    }
+
+    internal static void SetCulture(CultureInfo value)
+    {
+        resourceCulture = value;
+    }
+
+    internal static string GetText1()
+    {
+        return GetResourceManager().GetString("Text1", resourceCulture);
+    }
+
+    internal static string GetText2()
+    {
+        return GetResourceManager().GetString("Text2", resourceCulture);
+    }
+
+    internal static string GetText3()
+    {
+        return GetResourceManager().GetString("Text3", resourceCulture);
+    }
+
+    internal static string GetText4()
+    {
+        return GetResourceManager().GetString("Text4", resourceCulture);
+    }
+
+    internal static string GetText5()
+    {
+        return GetResourceManager().GetString("Text5", resourceCulture);
+    }
+
+    internal static string GetText6()
+    {
+        return GetResourceManager().GetString("Text6", resourceCulture);
+    }
+
+    internal static string GetText7()
+    {
+        return GetResourceManager().GetString("Text7", resourceCulture);
+    }
+
+    internal static string GetText8()
+    {
+        return GetResourceManager().GetString("Text8", resourceCulture);
+    }
+
+    internal static string GetText9()
+    {
+        return GetResourceManager().GetString("Text9", resourceCulture);
+    }
+
+    internal static string GetText10()
+    {
+        return GetResourceManager().GetString("Text10", resourceCulture);
+    }
+}

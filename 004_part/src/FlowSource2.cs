@@ -1,0 +1,31 @@
+/// <summary>
+/// Holds a limit, the used amount and a rate
+/// </summary>
+public sealed class FlowSource2
+{
+    private int limit;
+    private int used;
+    private decimal rate;
+
+    public FlowSource2( int limit, int used, decimal rate )
+    {
+        this.limit = limit;
+        this.used = used;
+        this.rate = rate;
+    }
+
+    public int Limit()
+    {
+        return limit;
+    }
+
+    public int Used()
+    {
+        return used;
+    }
+
+    public decimal Rate()
+    {
+        return rate;
+    }
+}

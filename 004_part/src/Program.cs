@@ -1,0 +1,45 @@
+using System;
+using QuataRo;
+using QuataRo.FlowCollector;
+using QuataRo.FlowCollector.Configuration;
+using System.ServiceProcess;
+using System.IO;
+using System.Threading;
+
+static class Program
+{
+    internal static void Main( string[] args )
+    {
+        string runAs = AppInfo.GetText6();
+        AppDomain.CurrentDomain.UnhandledException += CurrentDomain_UnhandledException;
+        if ( args.Length > 0 )
+        {
+            runAs = args[0];
+            Logger.Configure( Path.Combine( Environment.GetFolderPath( Environment.SpecialFolder.CommonApplicationData ), AppInfo.GetText4() ), runAs, LogLevels.Info | LogLevels.Warning | LogLevels.Error | LogLevels.Exception );
+            if ( runAs == AppInfo.GetText5() || runAs == AppInfo.GetText7() )
+            {
+                runAs = args[1];
+                FlowCollectorService startupParams = new FlowCollectorService( runAs );
+                startupParams.RunConsole();
+
+                int t = 1;
+                while ( t > 0 && !startupParams.flowStorage.IsCollectorTerminated )
+                    Thread.Sleep( 10 );
+
+                startupParams.Stop();
+            }
+            else
+            {
+                Logger.Status( "FlowCollector 1.6.4513.27280 service is starting" );
+                ServiceBase[] ServicesToRun;
+                ServicesToRun = new ServiceBase[] { new FlowCollectorService( runAs ) };
+                ServiceBase.Run( ServicesToRun );
+            }
+        }
+    }
+
+    private static void CurrentDomain_UnhandledException( object sender, UnhandledExceptionEventArgs e )
+    {
+        Logger.Exception( (Exception) e.ExceptionObject );
+    }
+}

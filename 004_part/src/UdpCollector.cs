@@ -1,0 +1,114 @@
+using QuataRo.FlowCollector.Protocols;
+using System;
+using System.Threading;
+
+/// <summary>
+/// Forwards the base server's receive and send callbacks to handler chains that can be changed
+/// while packets are arriving.
+/// </summary>
+public sealed class UdpCollector : UDPServer
+{
+    private PacketHandler receivedHandler;
+    private PacketSentHandler sentHandler;
+    private int port;
+
+    internal UdpCollector(int port) : base(port)
+    {
+        this.port = port;
+    }
+
+    public void AddReceivedHandler(PacketHandler func)
+    {
+        PacketHandler handler2;
+        // Lock-free add: if another thread swaps the chain between the read and the
+        // CompareExchange, the loop retries on the newer chain, so neither change is lost.
+        PacketHandler handler = this.receivedHandler;
+        do
+        {
+            handler2 = handler;
+            PacketHandler value = (PacketHandler) Delegate.Combine(handler2, func);
+            handler = Interlocked.CompareExchange<PacketHandler>(ref this.receivedHandler, value, handler2);
+        }
+        while ((object) handler != (object) handler2);
+    }
+
+    public void AddSentHandler(PacketSentHandler func)
+    {
+        PacketSentHandler handler2;
+        PacketSentHandler handler = this.sentHandler;
+        do
+        {
+            handler2 = handler;
+            PacketSentHandler value = (PacketSentHandler) Delegate.Combine(handler2, func);
+            handler = Interlocked.CompareExchange<PacketSentHandler>(ref this.sentHandler, value, handler2);
+        }
+        while ((object) handler != (object) handler2);
+    }
+
+    /// <summary>
+    /// Delegate.Remove leaves the chain unchanged when func is not in it, and yields null once the
+    /// last handler is gone.
+    /// </summary>
+    public void RemoveReceivedHandler(PacketHandler func)
+    {
+        PacketHandler handler2;
+        PacketHandler handler = this.receivedHandler;
+        do
+        {
+            handler2 = handler;
+            PacketHandler value = (PacketHandler) Delegate.Remove(handler2, func);
+            handler = Interlocked.CompareExchange<PacketHandler>(ref this.receivedHandler, value, handler2);
+        }
+        while ((object) handler != (object) handler2);
+    }
+
+    public void RemoveSentHandler(PacketSentHandler func)
+    {
+        PacketSentHandler handler2;
+        PacketSentHandler handler = this.sentHandler;
+        do
+        {
+            handler2 = handler;
+            PacketSentHandler value = (PacketSentHandler) Delegate.Remove(handler2, func);
+            handler = Interlocked.CompareExchange<PacketSentHandler>(ref this.sentHandler, value, handler2);
+        }
+        while ((object) handler != (object) handler2);
+    }
+
+    protected override void PacketReceived(UDPPacketBuffer buffer)
+    {
+        // With no handler registered the packet is dropped and nothing is logged.
+        if (this.receivedHandler != null)
+        {
+            Logger.Debug<string>("UDPListener: UDP packet received. Datagram length = {0}, remote endpoint = {1}", buffer.DataLength.ToString(), buffer.RemoteEndPoint.ToString());
+            this.receivedHandler(buffer);
+        }
+    }
+
+    protected override void PacketSent(UDPPacketBuffer buffer, int numBytes)
+    {
+        if (this.sentHandler != null)
+        {
+            this.sentHandler(buffer, numBytes);
+        }
+    }
+
+    public void StartServer()
+    {
+        base.Start();
+    }
+
+    public void StopServer()
+    {
+        base.Stop();
+    }
+
+    public int GetPort()
+    {
+        return this.port;
+    }
+
+    public delegate void PacketHandler(UDPPacketBuffer buffer);
+
+    public delegate void PacketSentHandler(UDPPacketBuffer buffer, int bytesSent);
+}

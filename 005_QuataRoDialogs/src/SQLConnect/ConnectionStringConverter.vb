@@ -1,0 +1,121 @@
+Namespace SQLConnect
+
+    ''' <summary>
+    ''' Converts SQL Server connection strings between the SqlClient keyword form and the provider
+    ''' or ODBC form.
+    ''' </summary>
+    Public Class ConnectionStringConverter
+
+
+#Region "Private Members"
+
+        ''' <summary>
+        ''' Splits the string on ';'. Keys compare case-insensitively and are not trimmed. A
+        ''' duplicate key throws in Add, and the catch returns the pairs collected before it.
+        ''' </summary>
+        Private Shared Function ADOConnectionStringParser(ByVal connectionString As String) As Dictionary(Of String, String)
+            Dim pairs As New Dictionary(Of String, String)(StringComparer.InvariantCultureIgnoreCase)
+
+            Try
+
+                Dim splitChars As Char() = New Char(0) {";"c}
+                Dim idx As Integer
+
+                For Each chunk As String In connectionString.Split(splitChars)
+                    idx = chunk.IndexOf("=")
+                    ' Chunks with no '=' or starting with '=' are skipped.
+                    If chunk.Trim.Length > 0 AndAlso idx > 0 Then
+                        ' The value is everything after the first '=', so "Password=a=b" gives
+                        ' "a=b".
+                        pairs.Add(chunk.Substring(0, idx), chunk.Substring(idx + 1))
+                    End If
+                Next
+            Catch
+            End Try
+
+            Return pairs
+        End Function
+
+
+#End Region
+
+#Region "Public Methods"
+
+        ' Converts A SQL 2008 ADO style Connection String to a .Net style Connection String 
+        Public Shared Function AdoToNet(ByVal ConnectionString As String) As String
+            Dim connstr As String
+            Dim pairs As Dictionary(Of String, String) = ADOConnectionStringParser(ConnectionString)
+
+            ' In this branch the indexer needs Data Source, User ID, Password, Encrypt and
+            ' TrustServerCertificate; a missing one throws KeyNotFoundException.
+            If Not pairs.ContainsKey("Initial Catalog") OrElse pairs("Initial Catalog").Length = 0 Then
+                'handle a missing Initial Catalog
+                connstr = "Data Source=" & pairs("Data Source") & ";User Id=" & pairs("User ID") & ";Password=" & pairs("Password") & ";"
+
+                ' A missing or SSPI value gives True only when Data Source is empty. Any other
+                ' value gives True.
+                If Not pairs.ContainsKey("Integrated Security") OrElse pairs("Integrated Security") = "SSPI" Then
+                    If pairs("Data Source") = String.Empty Then
+                        connstr &= "Integrated Security=True;"
+                    Else
+                        connstr &= "Integrated Security=False;"
+                    End If
+                Else
+                    connstr &= "Integrated Security=True;"
+                End If
+
+                connstr &= "Encrypt=" & pairs("Encrypt") & ";TrustServerCertificate=" & pairs("TrustServerCertificate") & ";"
+            Else
+                ' TryGetValue sets a missing key's variable to Nothing, which concatenates as
+                ' empty text.
+                Dim i As String = String.Empty
+                Dim s As String = String.Empty
+                Dim u As String = String.Empty
+                Dim p As String = String.Empty
+                Dim e As String = String.Empty
+                Dim t As String = String.Empty
+                pairs.TryGetValue("Data Source", s)
+                pairs.TryGetValue("User ID", u)
+                pairs.TryGetValue("Password", p)
+                pairs.TryGetValue("Encrypt", e)
+                pairs.TryGetValue("Initial Catalog", i)
+                pairs.TryGetValue("TrustServerCertificate", t)
+                ' For example, "Data Source=srv;Initial Catalog=db" gives "Data Source=srv;User
+                ' Id=;Password=;Encrypt=;Initial Catalog=db;TrustServerCertificate=;".
+                connstr = "Data Source=" & s & ";User Id=" & u & ";Password=" & p & ";Encrypt=" & e & ";Initial Catalog=" & i & ";TrustServerCertificate=" & t & ";"
+            End If
+            Return connstr
+        End Function
+
+
+        Public Enum enumDatabaseDriver
+            SQLOLEDB
+            SQLNCLI
+            SQLODBC
+        End Enum
+
+        ' Converts .NET style ConnectionString to an ADO Style Connection string
+        Public Shared Function NetToAdo(ByVal ConnectionString As String, Optional ByVal Driver As enumDatabaseDriver = enumDatabaseDriver.SQLODBC) As String
+            ' The builder throws ArgumentException on an unknown keyword, so the input must be
+            ' SqlClient-style.
+            Dim pairs = New Data.SqlClient.SqlConnectionStringBuilder(ConnectionString)
+            ' Assigning the property puts the Asynchronous Processing key into ConnectionString,
+            ' where the Replace calls look for it.
+            pairs.AsynchronousProcessing = False
+
+            ' --> turn off asynchronous processing
+            If Driver = enumDatabaseDriver.SQLOLEDB Then
+                ' Replace is case-sensitive and runs in order on the builder text. The ODBC
+                ' default renames keys, for example Data Source=srv to Server=srv.
+                Return "Provider=SQLOLEDB.1;" & pairs.ConnectionString.Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", "User ID=").Replace("Asynchronous Processing=False;", String.Empty)
+            ElseIf Driver = enumDatabaseDriver.SQLNCLI Then
+                Return "Provider=SQLNCLI10.1;" & pairs.ConnectionString.Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", "User ID=").Replace("Asynchronous Processing=False;", String.Empty)
+            Else : Return "Driver={SQL Server Native Client 10.0};" & pairs.ConnectionString.Replace("Data Source", "Server").Replace("Initial Catalog", "Database").Replace("Trusted Security", "Trusted_Connection").Replace("=SSPI", "=Yes").Replace("Password=", "Pwd=").Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", String.Empty).Replace("Asynchronous Processing=False;", String.Empty)
+            End If
+        End Function
+#End Region
+
+
+
+    End Class
+End Namespace
