@@ -102,6 +102,8 @@ Public Class RichTextBoxFinder : Implements System.IDisposable
             If locateResult < 0 Then
                 MsgBox(MessageText.LangRtfFind, MsgBoxStyle.Exclamation)
             Else
+                ' Mono's Find does not select the match itself.
+                _textbox.Select(locateResult, .txtFindText.Text.Length)
                 ' After the first hit, later clicks continue from the found match by default.
                 If FirstSearch Then
                     FirstSearch = False
