@@ -43,12 +43,12 @@ Partial Class AggregatorEdit
         '
         'olvcAgVersion
         '
-        Me.olvcAgVersion.AspectName = "FileVersion"
+        Me.olvcAgVersion.AspectName = "Version"
         resources.ApplyResources(Me.olvcAgVersion, "olvcAgVersion")
         '
         'olvcAgName
         '
-        Me.olvcAgName.AspectName = "FileName"
+        Me.olvcAgName.AspectName = "DisplayName"
         resources.ApplyResources(Me.olvcAgName, "olvcAgName")
         Me.olvcAgName.UseInitialLetterForGroup = True
         '

@@ -220,11 +220,34 @@ Public Class AggregatorEdit
         ' The reload signal is sent and mChanged cleared only after the file is written.
         If Serializer.ToXMLFile(Of FlowCollectorConfig)(fc2conf, configfile) = False Then
             MessageBox.Show(String.Format("Error writing configuration to file {0}.", "Configuration"))
-        Else : ServiceInstallerAPI.ServiceSendSignal(String.Format("Cannot send Reload Configuration signal to service {0}", "Flow Collector Service (fc2)"), 129)
+        Else : ServiceInstallerAPI.ServiceSendSignal("fc2", 129)
             mChanged = False
 
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Loads the page from fc2.xml, the file SaveConfiguration writes: the fields list, the checked
+    ''' key fields and the save interval.
+    ''' </summary>
+    Private Sub LoadConfiguration()
+        Dim fc2conf As FlowCollectorConfig = New FlowCollectorConfig
+        Dim cfg As StandaloneAggregatorConfiguration = New StandaloneAggregatorConfiguration
+        Try
+            fc2conf = Serializer.FromXMLFile(Of FlowCollectorConfig)(fc2conf, System.IO.Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder(), "fc2.xml"))
+            cfg = Serializer.FromXML(Of StandaloneAggregatorConfiguration)(cfg, fc2conf.AggregatorSpecialOptions)
+        Catch
+        End Try
+
+        mSelectedFields.Clear()
+        For Each name As String In cfg.AggregateKeyFields
+            Dim field As TemplateType
+            If [Enum].TryParse(name, field) Then mSelectedFields.Add(field)
+        Next
+        Me.AggregateFields.SetObjects(LoadTemplateItems())
+        Me.txtDatabaseSaveInterval.Text = fc2conf.DatabaseFlushInterval.ToString
+        mChanged = False
     End Sub
 
     Private Sub Setting_Changed(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -283,6 +283,43 @@ Public Class IPCollectorEdit
         ' stays set.
         bChanges = False
     End Sub
+    ''' <summary>
+    ''' Loads the page from the file SaveIPCollector writes; a missing or unreadable file shows the
+    ''' defaults of a new config.
+    ''' </summary>
+    Private Sub ResetIPCollector()
+        Dim config As New FlowCollectorConfig()
+        Try
+            config = SerializeExtensions.Serializer.FromXMLFile(Of FlowCollectorConfig)(config, System.IO.Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder(), GetConfigFileName()))
+        Catch
+        End Try
+
+        txtPort.Text = config.Ports
+        txtLogsFolder.Text = config.BinLogPath
+        txtMaxLogSize.Text = (config.MaxBinFileSize \ (1024 * 1024)).ToString
+        SQLConStr = New SqlConnectionStringBuilder(config.ConnectionString)
+        UpdateConnectionString()
+        ' The stored level may combine several flags; it is offered beside the single ones.
+        Dim levels As New List(Of LogLevels)(CType([Enum].GetValues(GetType(LogLevels)), LogLevels()))
+        If Not levels.Contains(config.LogLevel) Then levels.Add(config.LogLevel)
+        cmbLogLevel.DataSource = levels
+        If cmbCompressionMode.Items.Count = 0 Then
+            For Each mode As Object In [Enum].GetValues(GetType(FlowCollectorConfig.CompressionModeEnum))
+                cmbCompressionMode.Items.Add(mode)
+            Next
+            For Each period As Object In [Enum].GetValues(GetType(FlowCollectorConfig.NewLogPeriodEnum))
+                cmbNewLogPeriod.Items.Add(period)
+            Next
+        End If
+        ComboSelectItem(cmbLogLevel, config.LogLevel.ToString)
+        ComboSelectItem(cmbCompressionMode, config.CompressionMode.ToString)
+        ComboSelectItem(cmbNewLogPeriod, config.NewLogPeriod.ToString)
+        chkRespectTimeZone.Checked = config.RespectTimeZone
+        FlowSources.SetObjects(config.FlowSources)
+        RefreshServiceStatus()
+        bChanges = False
+    End Sub
+
     Private Sub Change(ByVal sender As System.Object, ByVal e As System.EventArgs)
         bChanges = True
     End Sub

@@ -46,32 +46,32 @@ Friend NotInheritable Class Images
     ''' CType throws InvalidCastException when the stored object is not a Bitmap. The other Image
     ''' members follow the same rules.
     ''' </summary>
-    Friend Shared Function Image1() As Global.System.Drawing.Bitmap
+    Friend Shared Function CopyImage() As Global.System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.ResolveString(1583234893), resourceCulture)
         Return CType(obj, Global.System.Drawing.Bitmap)
     End Function
 
-    Friend Shared Function Image2() As Global.System.Drawing.Bitmap
+    Friend Shared Function FindImage() As Global.System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.ResolveString(1583234931), resourceCulture)
         Return CType(obj, Global.System.Drawing.Bitmap)
     End Function
 
-    Friend Shared Function Image3() As Global.System.Drawing.Bitmap
+    Friend Shared Function Info() As Global.System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.ResolveString(1583234915), resourceCulture)
         Return CType(obj, Global.System.Drawing.Bitmap)
     End Function
 
-    Friend Shared Function Image4() As Global.System.Drawing.Bitmap
+    Friend Shared Function RefreshImage() As Global.System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.ResolveString(1583234920), resourceCulture)
         Return CType(obj, Global.System.Drawing.Bitmap)
     End Function
 
-    Friend Shared Function Image5() As Global.System.Drawing.Bitmap
+    Friend Shared Function SaveImage() As Global.System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.ResolveString(1583234846), resourceCulture)
         Return CType(obj, Global.System.Drawing.Bitmap)
     End Function
 
-    Friend Shared Function Image6() As Global.System.Drawing.Bitmap
+    Friend Shared Function ServiceStopped() As Global.System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.ResolveString(1583234817), resourceCulture)
         Return CType(obj, Global.System.Drawing.Bitmap)
     End Function

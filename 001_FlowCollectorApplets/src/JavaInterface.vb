@@ -181,10 +181,10 @@ Public Class SQLLogin
         Dim derivation As New Security.Cryptography.Rfc2898DeriveBytes(Passphrase, salt)
         Dim decryptor As New System.Security.Cryptography.CryptoStream(input, aes.CreateDecryptor(derivation.GetBytes(aes.KeySize / 8), derivation.GetBytes(aes.BlockSize / 8)), Security.Cryptography.CryptoStreamMode.Read)
         ReDim answer(cipherBytes.Length)
-        decryptor.Read(answer, 0, cipherBytes.Length)
+        Dim count As Integer = decryptor.Read(answer, 0, cipherBytes.Length)
         decryptor.Close()
         input.Close()
-        Return System.Text.Encoding.UTF8.GetString(answer)
+        Return System.Text.Encoding.UTF8.GetString(answer, 0, count)
     End Function
 
 
@@ -282,8 +282,6 @@ Public Interface IManagementApplet
     Function CanProcess(ByVal Key As String) As Boolean
 
     Function ItemClick(ByVal Key As String) As Boolean
-
-    Function Hide() As Boolean
 
     Sub Init(ByVal host As IManagementHost)
 

@@ -252,7 +252,7 @@ Public Class ServicesController
         UAC.VistaTools.RestartElevated()
     End Sub
 
-    Public Sub Init(ByVal pSettings As QuataRo.FlowCollector.Configuration.IManagementHost) Implements QuataRo.FlowCollector.Configuration.IManagementApplet.Init
+    Public Sub Init(ByVal pSettings As IManagementHost) Implements IManagementApplet.Init
         mHost = pSettings
         mHost.AddTreeSubitem(StringResolver.ResolveString(1583226675) _
                                , Strings2.kn() _
@@ -288,16 +288,16 @@ Public Class ServicesController
 
     End Sub
 
-    Public Function ItemClick(ByVal Key As String) As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.ItemClick
+    Public Function ItemClick(ByVal Key As String) As Boolean Implements IManagementApplet.ItemClick
         Return False
     End Function
 
-    Public Function PopupMenu(ByVal Key As String) As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.PopupMenu
+    Public Function PopupMenu(ByVal Key As String) As Boolean Implements IManagementApplet.PopupMenu
         Return False
 
     End Function
 
-    Public Function ToolbarPressed(ByVal Key As String) As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.ToolbarPressed
+    Public Function ToolbarPressed(ByVal Key As String) As Boolean Implements IManagementApplet.ToolbarPressed
         ' The key is uppercased before matching, so the resolved key it is compared with has to be
         ' upper case to match.
         Dim strKey As String = UCase(Key)
@@ -319,7 +319,7 @@ Public Class ServicesController
 
 
 
-    Public Function CanProcess(ByVal Key As String) As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.CanProcess
+    Public Function CanProcess(ByVal Key As String) As Boolean Implements IManagementApplet.CanProcess
         ' These four tests must stay in step with the branches in Show. Two of them are Like
         ' patterns rather than exact keys.
         Return Key = StringResolver.ResolveString(1583226675) Or _
@@ -328,11 +328,11 @@ Public Class ServicesController
                Key Like StringResolver.ResolveString(1583226565)
     End Function
 
-    Public Function CanHide() As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.CanHide
+    Public Function CanHide() As Boolean Implements IManagementApplet.CanHide
         Return True
     End Function
 
-    Public Function Show(ByVal Key As String) As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.Show
+    Public Function Show(ByVal Key As String) As Boolean Implements IManagementApplet.Show
         Try
             If Key = StringResolver.ResolveString(1583226675) Then
                 ' Exact keys are tested before patterns. The first match wins, and a key matching
@@ -398,11 +398,11 @@ Public Class ServicesController
         Return True
     End Function
 
-    Public Function IsSearchSupported() As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.IsSearchSupported
+    Public Function IsSearchSupported() As Boolean Implements IManagementApplet.IsSearchSupported
         Return False
     End Function
 
-    Public Function StartSearch(ByVal SearchText As String) As Boolean Implements QuataRo.FlowCollector.Configuration.IManagementApplet.StartSearch
+    Public Function StartSearch(ByVal SearchText As String) As Boolean Implements IManagementApplet.StartSearch
         Return True
     End Function
 

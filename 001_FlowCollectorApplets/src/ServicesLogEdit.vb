@@ -250,7 +250,7 @@ Public Class ServicesLogEdit
                     End If
                 End If
 
-                ReDim bytes(CInt(fs.Length - fs.Position))
+                ReDim bytes(CInt(fs.Length - fs.Position) - 1)
                 fs.Read(bytes, 0, bytes.Length)
                 ' The next append starts from here, so bytes already shown are not read twice.
                 m_curpos = fs.Length

@@ -56,227 +56,227 @@ Friend NotInheritable Class Strings2
     ''' returns Nothing when the name is not in the resources. It throws InvalidOperationException
     ''' when the stored resource is not a string.
     ''' </summary>
-    Friend Shared Function Text1() As String
+    Friend Shared Function ClearLogCaption() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234584), resourceCulture)
     End Function
 
-    Friend Shared Function Text2() As String
+    Friend Shared Function ClearLogQuestion() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234614), resourceCulture)
     End Function
 
-    Friend Shared Function Text3() As String
+    Friend Shared Function CollectorIPConfiguration() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234616), resourceCulture)
     End Function
 
-    Friend Shared Function Text4() As String
+    Friend Shared Function GroupBy() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234606), resourceCulture)
     End Function
 
-    Friend Shared Function Text5() As String
+    Friend Shared Function LockGroupingOn() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234522), resourceCulture)
     End Function
 
-    Friend Shared Function Text6() As String
+    Friend Shared Function LogClearedFormat() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234504), resourceCulture)
     End Function
 
-    Friend Shared Function Text7() As String
+    Friend Shared Function LogFileFilter() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234533), resourceCulture)
     End Function
 
-    Friend Shared Function Text8() As String
+    Friend Shared Function LogReadError() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234453), resourceCulture)
     End Function
 
-    Friend Shared Function Text9() As String
+    Friend Shared Function OpenFolderCaption() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234443), resourceCulture)
     End Function
 
-    Friend Shared Function Text10() As String
+    Friend Shared Function SaveImageKey() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234469), resourceCulture)
     End Function
 
-    Friend Shared Function Text11() As String
+    Friend Shared Function ServiceImage() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234395), resourceCulture)
     End Function
 
-    Friend Shared Function Text12() As String
+    Friend Shared Function ServiceStartLink() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234418), resourceCulture)
     End Function
 
-    Friend Shared Function Text13() As String
+    Friend Shared Function ServiceStopLink() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234322), resourceCulture)
     End Function
 
-    Friend Shared Function Text14() As String
+    Friend Shared Function SortAscending() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234353), resourceCulture)
     End Function
 
-    Friend Shared Function Text15() As String
+    Friend Shared Function SortDescending() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234256), resourceCulture)
     End Function
 
-    Friend Shared Function Text16() As String
+    Friend Shared Function TurnOffGroups() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234288), resourceCulture)
     End Function
 
-    Friend Shared Function Text17() As String
+    Friend Shared Function UnlockGroupingOn() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234195), resourceCulture)
     End Function
 
-    Friend Shared Function Text18() As String
+    Friend Shared Function Unsort() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234226), resourceCulture)
     End Function
 
-    Friend Shared Function Text19() As String
+    Friend Shared Function dq() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234140), resourceCulture)
     End Function
 
-    Friend Shared Function Text20() As String
+    Friend Shared Function dr() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234163), resourceCulture)
     End Function
 
-    Friend Shared Function Text21() As String
+    Friend Shared Function ds() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234076), resourceCulture)
     End Function
 
-    Friend Shared Function Text22() As String
+    Friend Shared Function dv() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234104), resourceCulture)
     End Function
 
-    Friend Shared Function Text23() As String
+    Friend Shared Function hh() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234003), resourceCulture)
     End Function
 
-    Friend Shared Function Text24() As String
+    Friend Shared Function hj() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233989), resourceCulture)
     End Function
 
-    Friend Shared Function Text25() As String
+    Friend Shared Function ht() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583234040), resourceCulture)
     End Function
 
-    Friend Shared Function Text26() As String
+    Friend Shared Function hu() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233949), resourceCulture)
     End Function
 
-    Friend Shared Function Text27() As String
+    Friend Shared Function ia() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233969), resourceCulture)
     End Function
 
-    Friend Shared Function Text28() As String
+    Friend Shared Function ja() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233964), resourceCulture)
     End Function
 
-    Friend Shared Function Text29() As String
+    Friend Shared Function jb() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233857), resourceCulture)
     End Function
 
-    Friend Shared Function Text30() As String
+    Friend Shared Function jg() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233899), resourceCulture)
     End Function
 
-    Friend Shared Function Text31() As String
+    Friend Shared Function km() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233807), resourceCulture)
     End Function
 
-    Friend Shared Function Text32() As String
+    Friend Shared Function kn() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233838), resourceCulture)
     End Function
 
-    Friend Shared Function Text33() As String
+    Friend Shared Function ko() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233728), resourceCulture)
     End Function
 
-    Friend Shared Function Text34() As String
+    Friend Shared Function kp() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233789), resourceCulture)
     End Function
 
-    Friend Shared Function Text35() As String
+    Friend Shared Function kq() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233685), resourceCulture)
     End Function
 
-    Friend Shared Function Text36() As String
+    Friend Shared Function ns() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233677), resourceCulture)
     End Function
 
-    Friend Shared Function Text37() As String
+    Friend Shared Function nt() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233720), resourceCulture)
     End Function
 
-    Friend Shared Function Text38() As String
+    Friend Shared Function nu() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233621), resourceCulture)
     End Function
 
-    Friend Shared Function Text39() As String
+    Friend Shared Function nv() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233604), resourceCulture)
     End Function
 
-    Friend Shared Function Text40() As String
+    Friend Shared Function nw() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233656), resourceCulture)
     End Function
 
-    Friend Shared Function Text41() As String
+    Friend Shared Function nx() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233564), resourceCulture)
     End Function
 
-    Friend Shared Function Text42() As String
+    Friend Shared Function ny() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233572), resourceCulture)
     End Function
 
-    Friend Shared Function Text43() As String
+    Friend Shared Function nz() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233473), resourceCulture)
     End Function
 
-    Friend Shared Function Text44() As String
+    Friend Shared Function oa() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233533), resourceCulture)
     End Function
 
-    Friend Shared Function Text45() As String
+    Friend Shared Function ob() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233512), resourceCulture)
     End Function
 
-    Friend Shared Function Text46() As String
+    Friend Shared Function oc() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233413), resourceCulture)
     End Function
 
-    Friend Shared Function Text47() As String
+    Friend Shared Function od() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233470), resourceCulture)
     End Function
 
-    Friend Shared Function Text48() As String
+    Friend Shared Function oe() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233365), resourceCulture)
     End Function
 
-    Friend Shared Function Text49() As String
+    Friend Shared Function SCSTATUS_ContinuePending() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233355), resourceCulture)
     End Function
 
-    Friend Shared Function Text50() As String
+    Friend Shared Function SCSTATUS_Other() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233376), resourceCulture)
     End Function
 
-    Friend Shared Function Text51() As String
+    Friend Shared Function SCSTATUS_PausePending() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233292), resourceCulture)
     End Function
 
-    Friend Shared Function Text52() As String
+    Friend Shared Function SCSTATUS_Paused() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233325), resourceCulture)
     End Function
 
-    Friend Shared Function Text53() As String
+    Friend Shared Function SCSTATUS_Running() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233219), resourceCulture)
     End Function
 
-    Friend Shared Function Text54() As String
+    Friend Shared Function SCSTATUS_StartPending() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233252), resourceCulture)
     End Function
 
-    Friend Shared Function Text55() As String
+    Friend Shared Function SCSTATUS_StopPending() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233179), resourceCulture)
     End Function
 
-    Friend Shared Function Text56() As String
+    Friend Shared Function SCSTATUS_Stopped() As String
         Return GetResourceManager().GetString(StringResolver.ResolveString(1583233200), resourceCulture)
     End Function
 

@@ -64,7 +64,7 @@ Partial Class frmExporterEdit
         'txtDescription
         '
         resources.ApplyResources(Me.txtDescription, "txtDescription")
-        Me.txtDescription.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.DataItem, "Name", True))
+        Me.txtDescription.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.DataItem, "Description", True))
         Me.txtDescription.Name = "txtDescription"
         '
         'Label3
@@ -75,7 +75,7 @@ Partial Class frmExporterEdit
         'txtCode
         '
         resources.ApplyResources(Me.txtCode, "txtCode")
-        Me.txtCode.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.DataItem, "IP", True))
+        Me.txtCode.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.DataItem, "Address", True))
         Me.txtCode.Name = "txtCode"
         '
         'Label1

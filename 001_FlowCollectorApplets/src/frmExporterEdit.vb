@@ -35,4 +35,9 @@ Public Class frmExporterEdit
         cmdOK.Enabled = System.Net.IPAddress.TryParse(txtCode.Text, dummy)
 
     End Sub
+
+    ''' <summary>The binding source the address and description boxes are bound to.</summary>
+    Public Function GetDataItemSource() As BindingSource
+        Return DataItem
+    End Function
 End Class

@@ -28,22 +28,22 @@ internal sealed class AppInfo
         resourceCulture = value;
     }
 
-    internal static string GetText1()
+    internal static string qc()
     {
         return GetResourceManager().GetString("Text1", resourceCulture);
     }
 
-    internal static string GetText2()
+    internal static string GetPlainFileNameFormat()
     {
         return GetResourceManager().GetString("Text2", resourceCulture);
     }
 
-    internal static string GetText3()
+    internal static string GetZipFileNameFormat()
     {
         return GetResourceManager().GetString("Text3", resourceCulture);
     }
 
-    internal static string GetText4()
+    internal static string ServiceFolderName()
     {
         return GetResourceManager().GetString("Text4", resourceCulture);
     }
@@ -58,17 +58,17 @@ internal sealed class AppInfo
         return GetResourceManager().GetString("Text6", resourceCulture);
     }
 
-    internal static string GetText7()
+    internal static string ServiceTypeFile()
     {
         return GetResourceManager().GetString("Text7", resourceCulture);
     }
 
-    internal static string GetText8()
+    internal static string GetGzipFileNameFormat()
     {
         return GetResourceManager().GetString("Text8", resourceCulture);
     }
 
-    internal static string GetText9()
+    internal static string GetZipEntryName()
     {
         return GetResourceManager().GetString("Text9", resourceCulture);
     }

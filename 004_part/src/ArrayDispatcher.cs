@@ -4,6 +4,6 @@ internal static class ArrayDispatcher {
     /// </summary>
     private static void Dispatch(string[] args) {
         string[] arguments = args;
-        q.ip(arguments);
+        Program.Main(arguments);
     }
 }

@@ -15,6 +15,10 @@ public abstract class CollectorBase
 
 	private Logger logger;
 
+	protected CollectorBase(FlowsStorage storage, ManualResetEvent stopEvent)
+	{
+	}
+
 	public abstract bool CanCollect();
 
 	public abstract bool CanStart();

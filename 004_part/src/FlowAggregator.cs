@@ -124,12 +124,12 @@ public sealed class FlowAggregator : CollectorBase
 							// time slot.
 							FlowKey key = new FlowKey
 							{
-								sn = ipv4SrcAddr,
-								sp = ipv4DstAddr,
-								so = srcPort,
-								sq = dstPort,
-								sr = protocol,
-								ss = RoundRecordDate(item.RecordDate)
+								sourceAddress = ipv4SrcAddr,
+								destinationAddress = ipv4DstAddr,
+								sourcePort = srcPort,
+								destinationPort = dstPort,
+								protocol = protocol,
+								timestamp = RoundRecordDate(item.RecordDate)
 							};
 							// Only DST_BYTES and SRC_BYTES are summed into the first stored
 							// record; its other fields keep the first record's values.
@@ -324,15 +324,15 @@ public sealed class FlowAggregator : CollectorBase
 						// Any mode coarser than Exact counts as a full period, because the test
 						// relies on enum order.
 						parameters["@useFullTimePeriod"].Value = aggregatorConfig.AggregateTime > AggregateTimeModeEnum.Exact;
-						parameters["@recordDate"].Value = item.Key.ss;
-						int num = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.sn));
-						int num2 = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.sp));
+						parameters["@recordDate"].Value = item.Key.timestamp;
+						int num = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.sourceAddress));
+						int num2 = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.destinationAddress));
 						parameters["@From_IP"].Value = num;
-						parameters["@From_Port"].Value = item.Key.so;
+						parameters["@From_Port"].Value = item.Key.sourcePort;
 						parameters["@To_IP"].Value = num2;
-						parameters["@To_Port"].Value = item.Key.sq;
+						parameters["@To_Port"].Value = item.Key.destinationPort;
 						parameters["@Bytes"].Value = flowRecord.outBytes;
-						parameters["@Protocol_ID"].Value = item.Key.sr;
+						parameters["@Protocol_ID"].Value = item.Key.protocol;
 						// outBytes is written as source to destination. inBytes is written as a
 						// second row with the endpoints swapped. A direction with zero bytes
 						// writes no row.
@@ -345,9 +345,9 @@ public sealed class FlowAggregator : CollectorBase
 							// The parameters are reused, so the swap has to come after the first
 							// execute.
 							parameters["@To_IP"].Value = num;
-							parameters["@To_Port"].Value = item.Key.so;
+							parameters["@To_Port"].Value = item.Key.sourcePort;
 							parameters["@From_IP"].Value = num2;
-							parameters["@From_Port"].Value = item.Key.sq;
+							parameters["@From_Port"].Value = item.Key.destinationPort;
 							parameters["@Bytes"].Value = flowRecord.inBytes;
 							sqlCommand.ExecuteNonQuery();
 						}
@@ -447,7 +447,7 @@ public sealed class FlowAggregator : CollectorBase
 			// This is a linear scan; the first range that contains the address decides.
 			foreach (SubnetRange item in value)
 			{
-				if (item.tc(a))
+				if (item.Contains(a))
 				{
 					return true;
 				}
@@ -466,9 +466,9 @@ public sealed class FlowAggregator : CollectorBase
 			// wins.
 			foreach (SubnetRange key in value.Keys)
 			{
-				if (key.tc(a))
+				if (key.Contains(a))
 				{
-					return key.td();
+					return key.ToRecord();
 				}
 			}
 		}

@@ -223,7 +223,7 @@ public sealed class FlowCollector2
 			{
 				int port = Convert.ToInt32(portText);
 				UdpCollector collector = new UdpCollector(port);
-				collector.AddPacketHandler(delegate(UDPPacketBuffer packet)
+				collector.AddReceivedHandler(delegate(UDPPacketBuffer packet)
 				{
 					try
 					{

@@ -12,8 +12,6 @@ using System.Windows.Forms;
 using System.Diagnostics;
 using NamedPipes;
 using System.Threading;
-using QuataRo.Common.Serialization;
-using QuataRo.Dialogs.Shared;
 using QuataRo.FlowCollector.Storage;
 using QuataRo.FlowCollector.Configuration;
 using QuataRo.FlowCollector.Protocols;

@@ -4,8 +4,7 @@ using System.Threading;
 using System.Data;
 using System.Data.SqlClient;
 using System.Data.SqlTypes;
-using QuataRo.FlowCollector.Shared;
-using QuataRo.FlowCollector.Protocols.NetFlow;
+using IPCollector;
 using QuataRo.FlowCollector.Storage;
 
 /// <summary>

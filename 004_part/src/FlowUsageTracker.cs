@@ -43,7 +43,7 @@ public sealed class FlowUsageTracker
 		SqlConnection sqlConnection = new SqlConnection(this.GetConnectionString());
 		try
 		{
-			if (this.startupValidator.tj(sqlConnection) > 0)
+			if (this.startupValidator.Reload(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338476));
 			}
@@ -51,15 +51,15 @@ public sealed class FlowUsageTracker
 			{
 				throw new Exception(StringCache.GetString(888338906));
 			}
-			if (this.deviceChecker.qy(sqlConnection) > 0)
+			if (this.deviceChecker.Reload(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338829));
 			}
-			if (this.usageAggregator.it(sqlConnection) > 0)
+			if (this.usageAggregator.LoadEntries(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338758));
 			}
-			if (this.recordCounter.op(sqlConnection) > 0)
+			if (this.recordCounter.LoadInterfaceMaps(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338694));
 			}
@@ -67,18 +67,18 @@ public sealed class FlowUsageTracker
 			{
 				throw new Exception(StringCache.GetString(888338743));
 			}
-			if (this.timeBandResolver.su(sqlConnection) > 0)
+			if (this.timeBandResolver.LoadTable(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888339183));
 			}
-			if (this.rateRuleStore.ql(sqlConnection) > 0)
+			if (this.rateRuleStore.LoadGroups(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888339106));
 			}
 			this.priceHistory.LoadPrices(sqlConnection);
 			// The monthly builder keeps its own connection string, separate from the short-lived
 			// connection opened here.
-			this.monthlyBuilder.qg = this.GetConnectionString();
+			this.monthlyBuilder.ConnectionString = this.GetConnectionString();
 			this.flushTimer.Elapsed += delegate(object sender, ElapsedEventArgs e)
 			{
 				this.CollectPendingCharges(sender, e);
@@ -164,24 +164,24 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			validity = this.startupValidator.tk(srcIp, srcPort, flowCaptureTime);
+			validity = this.startupValidator.FindBlock(srcIp, srcPort, flowCaptureTime);
 			if (validity != null)
 			{
 				windowId = validity.Id;
 				priority = validity.Priority;
-				contractId = this.recordCounter.oq(dstPort);
-				portGroup = this.recordCounter.os(dstPort);
+				contractId = this.recordCounter.GetInterfaceIndex(dstPort);
+				portGroup = this.recordCounter.GetSecondaryIndex(dstPort);
 				usageId = 0;
 				key = string.Empty;
 				try
 				{
 					description = this.recordStore.GetDescription(this.recordStore.GetLatestValue(contractId, priority));
-					deviceId = this.deviceChecker.qz(description, sqlConnection);
+					deviceId = this.deviceChecker.FindOrInsert(description, sqlConnection);
 					bool passed = this.recordStore.HasPassed(contractId, this.recordStore.GetLatestValue(contractId, priority));
 					// The version is passed only when the latest contract value has passed.
 					// Otherwise 0 stands for "no version", and the same convention appears in the
 					// key.
-					usageId = this.usageAggregator.iu(windowId, deviceId, passed ? validity.GetVersion() : 0, sqlConnection);
+					usageId = this.usageAggregator.FindOrCreateEntry(windowId, deviceId, passed ? validity.GetVersion() : 0, sqlConnection);
 					if (usageId == 0)
 					{
 						return;
@@ -213,7 +213,7 @@ public sealed class FlowUsageTracker
 					if (!this.trafficCounters.ContainsKey(key))
 					{
 						UlongPair counter = new UlongPair();
-						counter.SetLow(this.monthlyBuilder.qi(windowId, usageId, monthStart, monthEnd));
+						counter.SetLow(this.monthlyBuilder.GetOrLoadByteCount(windowId, usageId, monthStart, monthEnd));
 						this.trafficCounters.Add(key, counter);
 						if (!this.pendingCharges.ContainsKey(key))
 						{
@@ -241,7 +241,7 @@ public sealed class FlowUsageTracker
 				// ComputeCharge reports -1 in numActivePTContract when no contract applies. In
 				// that case no shares are produced and nothing is charged.
 				decimal rate = this.ComputeCharge(contractId, priority, flowCaptureTime, portGroup, out numActivePTContract);
-				List<UsageShare> shares = null;
+				List<Statistic> shares = null;
 				if (numActivePTContract != -1)
 				{
 					shares = this.LoadFlows(numActivePTContract, trafficInMB, bytesTransfered);
@@ -252,12 +252,12 @@ public sealed class FlowUsageTracker
 				}
 				if (shares != null)
 				{
-					foreach (UsageShare share in shares)
+					foreach (Statistic share in shares)
 					{
 						// The charge is bytes divided by 1048576 (the MB count), times the rate,
 						// times the share's factor. For example, 2097152 bytes at rate 0.5 with
 						// factor 1 gives 2 × 0.5 = 1.00.
-						decimal charge = share.gp() / new decimal(1048576) * (rate * (decimal)(double)share.gr());
+						decimal charge = share.GetTotal() / new decimal(1048576) * (rate * (decimal)(double)share.GetRatio());
 						lock (this.pendingCharges)
 						{
 							this.pendingCharges[key] = this.pendingCharges[key] + charge;
@@ -266,7 +266,7 @@ public sealed class FlowUsageTracker
 						{
 							if (this.trafficCounters.ContainsKey(key))
 							{
-								this.trafficCounters[key].Add(share.gp());
+								this.trafficCounters[key].Add(share.GetTotal());
 							}
 							else
 							{
@@ -302,7 +302,7 @@ public sealed class FlowUsageTracker
 		List<FlowCounters> rules = null;
 		SortedList<DateTime, int> byStart = new SortedList<DateTime, int>();
 		int hour = flowCaptureTime.Hour;
-		short timeBand = this.timeBandResolver.sv(flowCaptureTime, portGroup);
+		short timeBand = this.timeBandResolver.GetDayType(flowCaptureTime, portGroup);
 		entries = this.recordStore.GetEntries(srcContractID);
 		if (entries != null)
 		{
@@ -333,7 +333,7 @@ public sealed class FlowUsageTracker
 		}
 		if (activeContract != -1)
 		{
-			rules = this.rateRuleStore.qm(activeContract);
+			rules = this.rateRuleStore.GetGroup(activeContract);
 			if (rules != null)
 			{
 				foreach (FlowCounters rule in rules)
@@ -359,7 +359,7 @@ public sealed class FlowUsageTracker
 		return rate;
 	}
 
-	public List<UsageShare> LoadFlows(int contractID, ulong trafficInMB, ulong numBytes)
+	public List<Statistic> LoadFlows(int contractID, ulong trafficInMB, ulong numBytes)
 	{
 		return this.flowLoader.gv(contractID, trafficInMB, numBytes);
 	}
@@ -475,7 +475,7 @@ public sealed class FlowUsageTracker
 							{
 								this.trafficCounters.RemoveAt(j);
 							}
-							this.usageAggregator.iv(keyValuePair.Key, keyValuePair.Value);
+							this.usageAggregator.RemoveEntry(keyValuePair.Key, keyValuePair.Value);
 						}
 					}
 				}
@@ -519,9 +519,9 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			if (this.startupValidator.tj(sqlConnection) > 0)
+			if (this.startupValidator.Reload(sqlConnection) > 0)
 			{
-				Exception ex = this.startupValidator.tg;
+				Exception ex = this.startupValidator.lastError;
 				if (ex != null)
 				{
 					throw new Exception(string.Format(StringCache.GetString(888325407), ex.Message, ex.TargetSite.Module.Name, ex.TargetSite.Name));
@@ -534,17 +534,17 @@ public sealed class FlowUsageTracker
 				{
 					throw new Exception(StringCache.GetString(888325886));
 				}
-				if (this.deviceChecker.qy(sqlConnection) > 0)
+				if (this.deviceChecker.Reload(sqlConnection) > 0)
 				{
 					throw new Exception(StringCache.GetString(888325796));
 				}
-				if (this.usageAggregator.it(sqlConnection) > 0)
+				if (this.usageAggregator.LoadEntries(sqlConnection) > 0)
 				{
 					throw new Exception(StringCache.GetString(888325712));
 				}
 				lock (this.monthlyBuilder)
 				{
-					this.monthlyBuilder.qh();
+					this.monthlyBuilder.ClearCache();
 				}
 			}
 		}

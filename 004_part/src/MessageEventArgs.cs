@@ -7,6 +7,8 @@ public sealed class MessageEventArgs : EventArgs
 {
     private string message;
 
+    public MessageEventArgs(string message) => SetMessage(message);
+
     public string GetMessage() => message;
 
     private void SetMessage(string value) => message = value;

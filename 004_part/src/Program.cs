@@ -15,8 +15,8 @@ static class Program
         if ( args.Length > 0 )
         {
             runAs = args[0];
-            Logger.Configure( Path.Combine( Environment.GetFolderPath( Environment.SpecialFolder.CommonApplicationData ), AppInfo.GetText4() ), runAs, LogLevels.Info | LogLevels.Warning | LogLevels.Error | LogLevels.Exception );
-            if ( runAs == AppInfo.GetText5() || runAs == AppInfo.GetText7() )
+            Logger.Configure( Path.Combine( Environment.GetFolderPath( Environment.SpecialFolder.CommonApplicationData ), AppInfo.ServiceFolderName() ), runAs, LogLevels.Info | LogLevels.Warning | LogLevels.Error | LogLevels.Exception );
+            if ( runAs == AppInfo.GetText5() || runAs == AppInfo.ServiceTypeFile() )
             {
                 runAs = args[1];
                 FlowCollectorService startupParams = new FlowCollectorService( runAs );

@@ -65,8 +65,8 @@ public sealed class RuleNetwork1 : IComparable
   {
     // Throws InvalidCastException for any other type and NullReferenceException for null. It never
     // returns 0, even for equal starts.
-    RuleNetwork ruleNetwork = (RuleNetwork) obj;
-    if (this.fromIp >= (long) ruleNetwork.FromAddress)
+    RuleNetwork1 ruleNetwork = (RuleNetwork1) obj;
+    if (this.fromIp >= (long) ruleNetwork.GetFromIp())
       return 1;
     return -1;
   }

@@ -124,6 +124,8 @@ internal static class StringCache
                     Assembly executingAssembly = Assembly.GetExecutingAssembly();
                     state |= 1610370;
                     Stream resource = executingAssembly.GetManifestResourceStream(ResourceName);
+                    if (resource == null)
+                        return "X0X";
                     StackTrace trace = new StackTrace(1, false);
                     state ^= 6471;
                     StackFrame frame = trace.GetFrame(0);
@@ -220,7 +222,7 @@ internal static class StringCache
             bool compressed = (header & int.MinValue) != 0;
             bool ascii = (header & 0x20000000) != 0;
             header &= 0x0FFFFFFF;
-            byte[] data = ax.sw(key, reader.ReadBytes(header));
+            byte[] data = StreamTransform.Transform(key, reader.ReadBytes(header));
             if ((publicKeyToken != null) != (state != 1607814))
             {
                 for (int i = 0; i < header; i++)

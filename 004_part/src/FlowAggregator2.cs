@@ -1,0 +1,62 @@
+using System.Threading;
+
+/// <summary>
+/// Aggregator2: takes the stored records as they are into the database through FlowRecordStore.
+/// </summary>
+public sealed class FlowAggregator2 : CollectorBase
+{
+	private FlowsStorage storage;
+
+	private FlowRecordStore store;
+
+	private Thread processThread;
+
+	private volatile bool running;
+
+	public FlowAggregator2(FlowsStorage a, ManualResetEvent b)
+		: base(a, b)
+	{
+		storage = a;
+	}
+
+	public override bool CanCollect()
+	{
+		if (running)
+		{
+			Logger.Error("Already started");
+			return false;
+		}
+		store = new FlowRecordStore(GetConfig().ConnectionString);
+		running = true;
+		processThread = new Thread(ProcessLoop) { Name = "Processor", IsBackground = true };
+		processThread.Start();
+		return true;
+	}
+
+	public override bool CanStart()
+	{
+		running = false;
+		if (processThread != null)
+		{
+			processThread.Join();
+		}
+		return true;
+	}
+
+	public override bool CanStop()
+	{
+		return running;
+	}
+
+	private void ProcessLoop()
+	{
+		while (running)
+		{
+			Thread.Sleep(500);
+			foreach (FlowRecord record in storage.GetRecords())
+			{
+				store.AddRecord(record);
+			}
+		}
+	}
+}
