@@ -73,7 +73,7 @@ CREATE TABLE FlowCollector.StatNonHandled (
     outPkts int NULL,
     srcMac varchar(12) NULL,
     dstMac varchar(12) NULL,
-    nextHop bigint NULL
+    nextHop varchar(39) NULL -- the next hop address as text, as FlowRecordStore buffers it
 );
 CREATE TABLE FlowCollector.AccountingPeriod (
     PeriodStart datetime NOT NULL

@@ -76,6 +76,10 @@ public sealed class FlowAggregator : CollectorBase
 							{
 								Logger.Debug("Process record: ", item.ToString());
 							}
+							if (aggregatorConfig.OnlineCharging)
+							{
+								usageTracker.RecordUsage(item.ipv4SrcAddr, item.SrcPort, item.DstPort, item.RecordDate, item.outBytes + item.inBytes);
+							}
 							uint ipv4SrcAddr = item.ipv4SrcAddr;
 							uint ipv4DstAddr = item.ipv4DstAddr;
 							// Ports and protocol stay zero when they are aggregated, so flows that
@@ -248,6 +252,10 @@ public sealed class FlowAggregator : CollectorBase
 			LoadSubnetTrees();
 			LoadSubnetLists();
 			usageTracker.SetConnectionString(GetConfig().ConnectionString);
+			if (aggregatorConfig.OnlineCharging)
+			{
+				usageTracker.InitializeStorage();
+			}
 			Logger.Debug("Database prepared");
 		}
 		catch (Exception e)
@@ -488,8 +496,8 @@ public sealed class FlowAggregator : CollectorBase
 	}
 
 	/// <summary>
-	/// Only whole seconds and minutes are subtracted, so milliseconds stay. Example: 10:37:42.5
-	/// with TenMinutes gives 10:30:00.5.
+	/// Every mode but Exact drops the seconds and their fractions. Example: 10:37:42.5 with
+	/// TenMinutes gives 10:30:00.
 	/// </summary>
 	private DateTime RoundRecordDate(DateTime a)
 	{
@@ -498,14 +506,14 @@ public sealed class FlowAggregator : CollectorBase
 		case AggregateTimeModeEnum.Exact:
 			return a;
 		case AggregateTimeModeEnum.Minute:
-			return a.AddSeconds(0 - a.Second);
+			return a.AddTicks(0 - a.Ticks % TimeSpan.TicksPerMinute);
 		case AggregateTimeModeEnum.TenMinutes:
 		{
-			DateTime result2 = a.AddSeconds(0 - a.Second);
+			DateTime result2 = a.AddTicks(0 - a.Ticks % TimeSpan.TicksPerMinute);
 			return result2.AddMinutes(0 - a.Minute % 10);
 		}
 		case AggregateTimeModeEnum.Hourly:
-			return a.AddSeconds(0 - a.Second).AddMinutes(0 - a.Minute);
+			return a.AddTicks(0 - a.Ticks % TimeSpan.TicksPerMinute).AddMinutes(0 - a.Minute);
 		case AggregateTimeModeEnum.Daily:
 			return a.Date;
 		default:

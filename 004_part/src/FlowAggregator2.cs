@@ -39,6 +39,8 @@ public sealed class FlowAggregator2 : CollectorBase
 		if (processThread != null)
 		{
 			processThread.Join();
+			// What the store still buffers goes out now, as FlowAggregator flushes on stop.
+			store.Flush();
 		}
 		return true;
 	}

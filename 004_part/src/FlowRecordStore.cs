@@ -389,7 +389,7 @@ public sealed class FlowRecordStore
     /// <summary>
     /// Swaps the buffer for an empty one and writes the old buffer in a separate thread
     /// </summary>
-    private void Flush()
+    public void Flush()
     {
         try
         {

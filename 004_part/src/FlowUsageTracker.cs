@@ -43,6 +43,7 @@ public sealed class FlowUsageTracker
 		SqlConnection sqlConnection = new SqlConnection(this.GetConnectionString());
 		try
 		{
+			sqlConnection.Open();
 			if (this.startupValidator.Reload(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338476));

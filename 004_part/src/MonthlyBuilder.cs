@@ -43,6 +43,7 @@ public sealed class MonthlyBuilder
 
         using (SqlConnection cboard = new SqlConnection(ConnectionString))
         {
+            cboard.Open();
             SqlCommand cmd = StoredProcedureFactory.CreateCommand(cboard, "[FlowCollector].[spGetMonthlyTraffic]", true);
             cmd.Parameters["@SeverityID"].Value = severityID;
             cmd.Parameters["@PrefixID"].Value = prefixID;
@@ -60,9 +61,8 @@ public sealed class MonthlyBuilder
             ulong traffic = 0;
             if (cmd.Parameters["@TrafficBytes"].Value != DBNull.Value && cmd.Parameters["@TrafficBytes"].Value != null)
             {
-                // Unboxing needs the output value to be a ulong. Any other boxed type throws, and
-                // this method does not catch it.
-                traffic = (ulong)cmd.Parameters["@TrafficBytes"].Value;
+                // The bigint output comes back as a long.
+                traffic = (ulong)(long)cmd.Parameters["@TrafficBytes"].Value;
             }
             decimal monthly = 0;
             if (cmd.Parameters["@MonthlyTraffic"].Value != DBNull.Value && cmd.Parameters["@MonthlyTraffic"].Value != null)
@@ -90,6 +90,7 @@ public sealed class MonthlyBuilder
 
             using (SqlConnection cboard = new SqlConnection(ConnectionString))
             {
+                cboard.Open();
                 SqlCommand cmd = StoredProcedureFactory.CreateCommand(cboard, "[FlowCollector].[spGetMonthlyTraffic]", true);
                 cmd.Parameters["@SeverityID"].Value = severityID;
                 cmd.Parameters["@PrefixID"].Value = prefixID;
@@ -98,7 +99,7 @@ public sealed class MonthlyBuilder
                 cmd.ExecuteNonQuery();
                 int totalsID = (int)cmd.Parameters[0].Value;
                 decimal monthly = (decimal)cmd.Parameters["@MonthlyTraffic"].Value;
-                ulong traffic = (ulong)cmd.Parameters["@TrafficBytes"].Value;
+                ulong traffic = (ulong)(long)cmd.Parameters["@TrafficBytes"].Value;
                 dictCache.Add(key, new TrafficTotals(totalsID, severityID, prefixID, monthly, prefixStart, prefixEnd, traffic));
                 return monthly;
             }
