@@ -371,6 +371,10 @@ public sealed class FlowCollector2
 			});
 			collectors.Clear();
 		}
+		if (broadcaster != null)
+		{
+			broadcaster.Stop();
+		}
 		// Waits ten seconds before closing the log writer so packet handlers already running can
 		// finish writing.
 		Thread.Sleep(10000);

@@ -54,7 +54,8 @@ public sealed class TcpBroadcaster
 	}
 
 	/// <summary>
-	/// Clears the client list but leaves the listener and the client sockets open.
+	/// Clears the client list and closes the listener, so a new broadcaster can take the port; the
+	/// client sockets stay open.
 	/// </summary>
 	public void Stop()
 	{
@@ -66,6 +67,7 @@ public sealed class TcpBroadcaster
 			}
 		}
 		this.clients.Clear();
+		this.listener.Stop();
 	}
 
 	private void AcceptLoop()

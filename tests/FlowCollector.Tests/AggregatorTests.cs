@@ -222,25 +222,33 @@ namespace FlowCollector.Tests
             try
             {
                 service.RunConsole();
-                using (TcpClient client = new TcpClient())
-                {
-                    client.Connect(IPAddress.Loopback, 10888);
-                    Thread.Sleep(500);
-                    Collector.Send(Collector.V5(80, 443), port);
-                    // The line's format and its line end are hidden strings: each comes out as the placeholder.
-                    string expected = "X0XX0XX0XX0X";
-                    byte[] received = new byte[expected.Length];
-                    client.ReceiveTimeout = 10000;
-                    for (int read = 0; read < received.Length; )
-                        read += client.GetStream().Read(received, read, received.Length - read);
-                    Assert.Equal(expected, Encoding.ASCII.GetString(received));
-                }
+                ReceiveLine(port);
+                // A reload (custom command 129) restarts the collector, whose new broadcaster takes the port again.
+                typeof(FlowCollectorService).GetMethod("OnCustomCommand", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(service, new object[] { 129 });
+                ReceiveLine(port);
             }
             finally
             {
                 service.Stop();
             }
             Collector.Clean(name);
+        }
+
+        private static void ReceiveLine(int port)
+        {
+            using (TcpClient client = new TcpClient())
+            {
+                client.Connect(IPAddress.Loopback, 10888);
+                Thread.Sleep(500);
+                Collector.Send(Collector.V5(80, 443), port);
+                // The line's format and its line end are hidden strings: each comes out as the placeholder.
+                string expected = "X0XX0XX0XX0X";
+                byte[] received = new byte[expected.Length];
+                client.ReceiveTimeout = 10000;
+                for (int read = 0; read < received.Length; )
+                    read += client.GetStream().Read(received, read, received.Length - read);
+                Assert.Equal(expected, Encoding.ASCII.GetString(received));
+            }
         }
 
         private static FlowRecord[] PortsAndProtocols(string exporter) => new[]
