@@ -28,8 +28,13 @@ namespace SerializeExtensions
         {
             try
             {
-                using (StreamWriter writer = new StreamWriter(path, false, Encoding.UTF8))
-                    new XmlSerializer(typeof(T)).Serialize(writer, value);
+                // Serialized in memory first, so a failure leaves the file as it was.
+                using (MemoryStream buffer = new MemoryStream())
+                {
+                    using (StreamWriter writer = new StreamWriter(buffer, Encoding.UTF8))
+                        new XmlSerializer(typeof(T)).Serialize(writer, value);
+                    File.WriteAllBytes(path, buffer.ToArray());
+                }
                 return true;
             }
             catch

@@ -73,7 +73,7 @@ internal sealed class AppInfo
         return GetResourceManager().GetString("Text9", resourceCulture);
     }
 
-    internal static string GetText10()
+    internal static string RegistrationSwitch()
     {
         return GetResourceManager().GetString("Text10", resourceCulture);
     }

@@ -230,7 +230,9 @@ public sealed class FlowCollector2
 						IPEndPoint iPEndPoint = (IPEndPoint)packet.RemoteEndPoint;
 						byte[] addressBytes = iPEndPoint.Address.GetAddressBytes();
 						// The first packet from an address not ignored and not yet seen adds it to
-						// the configured sources as inactive and raises statusChanged once.
+						// the configured sources as inactive and raises statusChanged once; packets are
+						// handled side by side, so the lock keeps a second one from adding it again.
+						lock (knownSources)
 						if (!IgnoredAddresses.Contains(iPEndPoint.Address) && !knownSources.Contains(iPEndPoint.Address))
 						{
 							Logger.Status(string.Format(StringCache.GetString(888333328), iPEndPoint.Address));

@@ -149,6 +149,8 @@ public sealed class FlowCollectorService : ServiceBase
                     Logger.Error(AggregatorWatchDogEventWaitHandle.Format(StringCache.GetString(888324207)), EventLogEntryType.Error);
                     m_ExitTimer.Start();
                 }
+
+                m_TimerWatchDog.Start();
             }
         }
         catch (Exception ex)
@@ -201,8 +203,9 @@ public sealed class FlowCollectorService : ServiceBase
 
     protected override void OnPause()
     {
-        // Asks the service control manager for 3000 ms more while the aggregators stop.
-        RequestAdditionalTime(3000);
+        // Asks the service control manager for 3000 ms more while the aggregators stop; Mono's
+        // mono-service has none to ask, and throws NotImplementedException.
+        try { RequestAdditionalTime(3000); } catch (NotImplementedException) { }
         m_FlowsAggregator.Stop();
         m_Aggregator.CanStart();
         Logger.Status(Labels.GetLabel19());
@@ -266,8 +269,11 @@ public sealed class FlowCollectorService : ServiceBase
                 Logger.Status(Labels.GetLabel05());
             }
 
-            // A new aggregator object replaces the old one; the old one is not stopped here.
+            // A new aggregator object replaces the old one: the old one is stopped first (its
+            // thread would keep the process after OnStop) and the new one started.
+            m_Aggregator.CanStart();
             CreateAggregator();
+            m_Aggregator.CanCollect();
 
             Logger.Status(Labels.GetLabel15());
         }

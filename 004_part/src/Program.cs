@@ -5,9 +5,11 @@ using QuataRo.FlowCollector.Configuration;
 using System.ServiceProcess;
 using System.IO;
 using System.Threading;
+using System.Windows.Forms;
 
 static class Program
 {
+    [STAThread]
     internal static void Main( string[] args )
     {
         string runAs = AppInfo.GetText6();
@@ -28,6 +30,9 @@ static class Program
 
                 startupParams.Stop();
             }
+            else if ( runAs == AppInfo.RegistrationSwitch() )
+                // No encrypted public key ships, so every licence verification in the wizard refuses.
+                Application.Run( new RegistrationWizardForm( Application.ProductName, null ) );
             else
             {
                 Logger.Status( "FlowCollector 1.6.4513.27280 service is starting" );

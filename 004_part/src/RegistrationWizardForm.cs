@@ -205,12 +205,12 @@ internal sealed class RegistrationWizardForm : Form
 
   public void ShowRegistryDetails(LicenseValidator license)
   {
-    this.registryNameTextBox.Text = license.GetLicenseData().sg(ConfigNames.SettingKey01, string.Empty);
-    this.registryCompanyTextBox.Text = license.GetLicenseData().sg(ConfigNames.SettingKey02, string.Empty);
+    this.registryNameTextBox.Text = license.GetLicenseData().GetValue(ConfigNames.SettingKey01, string.Empty);
+    this.registryCompanyTextBox.Text = license.GetLicenseData().GetValue(ConfigNames.SettingKey02, string.Empty);
     DateTime? expiryDate = license.GetExpiryDate();
     // A null expiry date gives an empty string here.
     this.installDateTextBox.Text = expiryDate.ToString();
-    this.productVersionTextBox.Text = license.GetLicenseData().sb.ToString();
+    this.productVersionTextBox.Text = license.GetLicenseData().xmlVersion.ToString();
     // Any status other than 0 shows the message.
     if (license.GetStatus() == 0)
       this.registryStatusLabel.Text = string.Empty;

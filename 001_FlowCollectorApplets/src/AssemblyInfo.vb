@@ -1,0 +1,2 @@
+' The tests call ServiceInstallerAPI, which is Friend.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Applets.Tests")>
