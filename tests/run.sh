@@ -11,7 +11,8 @@ dlls=$(ls "$PWD"/tests/*/bin/Debug/*.Tests.dll 2>/dev/null)
 out=$(mktemp -d)
 rc=0
 # One Xvfb for all the GUI tests; it picks a free display itself and says which once it is ready.
-Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp 3>"$out/display" >/dev/null 2>&1 & xvfb=$!
+# -noreset: without it the server resets when its last client leaves and refuses whoever connects meanwhile.
+Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp -noreset 3>"$out/display" >/dev/null 2>&1 & xvfb=$!
 trap 'kill $xvfb 2>/dev/null' EXIT
 for i in $(seq 100); do [ -s "$out/display" ] && break; sleep 0.1; done
 export DISPLAY=":$(cat "$out/display")"

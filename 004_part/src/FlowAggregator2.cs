@@ -39,6 +39,7 @@ public sealed class FlowAggregator2 : CollectorBase
 		if (processThread != null)
 		{
 			processThread.Join();
+			store.Stop();
 			// What the store still buffers goes out now, as FlowAggregator flushes on stop.
 			store.Flush();
 		}

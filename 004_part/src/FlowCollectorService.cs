@@ -167,6 +167,7 @@ public sealed class FlowCollectorService : ServiceBase
         try
         {
             Logger.Info(Labels.GetLabel26());
+            m_TimerWatchDog.Stop();
             m_FlowsAggregator.Stop();
             Logger.Info(Labels.GetLabel25());
 

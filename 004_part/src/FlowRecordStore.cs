@@ -129,6 +129,15 @@ public sealed class FlowRecordStore
         insertTimer.Start();
     }
 
+    /// <summary>
+    /// Stops the reset and insert timers, as the aggregator that made this store stops
+    /// </summary>
+    public void Stop()
+    {
+        resetTimer.Dispose();
+        insertTimer.Dispose();
+    }
+
     #endregion
 
     #region Timer Callback Functions

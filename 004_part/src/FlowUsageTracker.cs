@@ -497,6 +497,9 @@ public sealed class FlowUsageTracker
 	/// </summary>
 	public void FlushAll()
 	{
+		// Called as the aggregator stops: the timers stop first, and what they would have sent goes now.
+		this.flushTimer.Stop();
+		this.sweepTimer.Stop();
 		try
 		{
 			this.SaveCharges(this.pendingCharges);

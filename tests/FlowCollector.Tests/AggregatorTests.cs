@@ -358,6 +358,7 @@ namespace FlowCollector.Tests
             store.AddRecord(Record("10.0.6.1", "10.6.0.1", "10.6.0.2", 1, 80, 6, 10, 0, 1, 2));
             store.AddRecord(Record("10.0.6.1", "10.6.0.1", "10.6.0.2", 1, 81, 6, 10, 0, 3, 1));
             store.AddRecord(Record("10.0.6.1", "10.6.0.1", "10.6.0.2", 1, 82, 6, 10, 0, 2, 1));
+            store.Stop();
             string exporter = "dataExporterID = " + sql.Rows("FlowCollector.FlowExporter", "IPAddress = '10.0.6.1'").Single()["FlowExporterID"];
             Assert.True(Collector.WaitFor(() => sql.Rows("FlowCollector.StatNonHandled", exporter).Length == 2));
             Assert.Equal(new[] { 80, 82 }, sql.Rows("FlowCollector.StatNonHandled", exporter).Select(r => (int)r["dstPort"]).OrderBy(p => p));
