@@ -274,7 +274,7 @@ Public Class AggregatorEdit
         End If
     End Function
 
-    Private Sub Numeric_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub Numeric_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtDatabaseSaveInterval.KeyPress
         If Asc(e.KeyChar) < 48 OrElse Asc(e.KeyChar) > 57 Then
             ' Cancel the keystroke
             e.Handled = True

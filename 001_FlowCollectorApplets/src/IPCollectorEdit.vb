@@ -365,7 +365,7 @@ Public Class IPCollectorEdit
 
     End Function
 
-    Private Sub KeyDigitOnlyKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub KeyDigitOnlyKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtMaxLogSize.KeyPress
         With e
             ' Only the digits 0 to 9 (codes 48 to 57) are accepted. Backspace (code 8) is let
             ' through so the user can still correct.

@@ -111,6 +111,25 @@ Public Class AppletsTests
         Assert.Equal(before, File.ReadAllBytes(AggregatorFile))
     End Sub
 
+    ''' <summary>Types each character into the box as a keystroke does (WM_CHAR through its window procedure).</summary>
+    Private Shared Sub Type(target As Control, text As String)
+        Dim wndProc = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        For Each c In text
+            wndProc.Invoke(target, {Message.Create(target.Handle, &H102, New IntPtr(AscW(c)), IntPtr.Zero)})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DigitBoxes_RefuseALetterAndKeepADigit()
+        Serializer.ToXMLFile(New FlowCollectorConfig With {.Ports = "2055"}, SettingsFile)
+        WriteAggregatorFile(60)
+        For Each target In {Box(Open(Of IPCollectorEdit)("IPCOLLECTOR"), "txtMaxLogSize"), Box(Open(Of AggregatorEdit)("SETT_AGGREGATOR"), "txtDatabaseSaveInterval")}
+            target.Text = ""
+            Type(target, "x7")
+            Assert.Equal("7", target.Text)
+        Next
+    End Sub
+
     Private Shared Sub WaitFor(condition As Func(Of Boolean))
         Dim until = DateTime.Now.AddSeconds(10)
         Do Until condition() OrElse DateTime.Now > until
