@@ -177,8 +177,10 @@ public sealed class FlowAggregator : CollectorBase
 			flushTimer.Dispose();
 			flushTimer = null;
 		}
-		// Pending records and usage totals are written out before the processor thread is joined.
+		// Pending records and usage totals are written out before the processor thread is joined;
+		// the tracker's timers stop first, as the flush timer did.
 		FlushBuffer();
+		usageTracker.Stop();
 		usageTracker.FlushAll();
 		if (processThread != null)
 		{

@@ -101,6 +101,15 @@ public sealed class FlowUsageTracker
 	}
 
 	/// <summary>
+	/// Stops the flush and sweep timers, as the aggregator that owns this tracker stops.
+	/// </summary>
+	public void Stop()
+	{
+		this.flushTimer.Stop();
+		this.sweepTimer.Stop();
+	}
+
+	/// <summary>
 	/// Takes every charge above 0.01 and resets it to zero while holding the lock. The snapshot is
 	/// then saved on a background thread, so the lock is never held during SQL work.
 	/// </summary>
@@ -497,9 +506,6 @@ public sealed class FlowUsageTracker
 	/// </summary>
 	public void FlushAll()
 	{
-		// Called as the aggregator stops: the timers stop first, and what they would have sent goes now.
-		this.flushTimer.Stop();
-		this.sweepTimer.Stop();
 		try
 		{
 			this.SaveCharges(this.pendingCharges);
