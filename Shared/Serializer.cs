@@ -48,7 +48,7 @@ namespace SerializeExtensions
         {
             if (!File.Exists(path))
                 return defaultValue;
-            using (StreamReader reader = new StreamReader(path))
+            using (StreamReader reader = new StreamReader(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
                 return (T)new XmlSerializer(typeof(T)).Deserialize(reader);
         }
     }
