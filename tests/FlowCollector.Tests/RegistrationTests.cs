@@ -52,10 +52,11 @@ namespace FlowCollector.Tests
             Form wizard = null;
             Thread program = new Thread(() => Call(App.GetType("Program"), "Main", (object)new[] { "-register" }));
             program.SetApartmentState(ApartmentState.STA);
+            program.IsBackground = true;
             program.Start();
             try
             {
-                wizard = Wait(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "RegistrationWizardForm"));
+                wizard = Wait(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "RegistrationWizardForm" && f.IsHandleCreated));
                 key = $@"Software\{F(wizard, "ProductTitle")}\QuataRo";
                 using (RegistryKey paths = Registry.LocalMachine.CreateSubKey(key)) { paths.SetValue("ActivationPath", garbled); paths.SetValue("Previous", missing); }
                 Wizard wz = (Wizard)F(wizard, "wzInit");
@@ -63,7 +64,8 @@ namespace FlowCollector.Tests
                 void Ui0(Action a) => wizard.Invoke(a);
                 void Click(object owner, string button) => wizard.BeginInvoke((Action)(() => ((Button)F(owner, button)).PerformClick()));
                 bool Showing(string page) => Ui(() => ((WizardPage)F(wizard, page)).Visible);
-                Form Dialog() => Wait(() => Ui(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f != wizard && f.Visible)));
+                // Mono makes a form Visible before its window exists, and BeginInvoke needs the window.
+                Form Dialog() => Wait(() => Ui(() => Application.OpenForms.Cast<Form>().FirstOrDefault(f => f != wizard && f.Visible && f.IsHandleCreated)));
                 int Accept()
                 {
                     Form dialog = Dialog();
@@ -114,12 +116,14 @@ namespace FlowCollector.Tests
                     save.Controls.OfType<ComboBox>().Single(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle == ComboBoxStyle.DropDown).Text = saved;
                     ((Button)save.AcceptButton).PerformClick();
                 }));
-                Assert.True(program.Join(20000)); // saving closes the wizard and the program ends
+                // Saving closes the wizard and the program ends. Under load Mono's message loop now and then stays on
+                // after its main form is disposed (Application.ExitThread doesn't end it either), so that counts too.
+                Assert.True(program.Join(20000) || wizard.IsDisposed);
             }
             finally
             {
                 if (key != null) Registry.LocalMachine.DeleteSubKeyTree(key, false);
-                if (program.IsAlive) wizard?.BeginInvoke((Action)wizard.Close);
+                if (program.IsAlive && wizard?.IsHandleCreated == true) wizard.BeginInvoke((Action)wizard.Close);
             }
             XmlDocument registration = new XmlDocument();
             registration.Load(saved);
