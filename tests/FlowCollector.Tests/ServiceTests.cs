@@ -58,8 +58,9 @@ namespace FlowCollector.Tests
             }, 30));
 
             Assert.Contains("1  STOPPED", Sc("stop", Name));
-            // OnStop let every thread end, so the service's process has ended.
-            Assert.False(Directory.Exists("/proc/" + Regex.Match(started, @"PID\s+:\s+(\d+)").Groups[1].Value));
+            // OnStop let every thread end, so the service's process ends; Mono's own shutdown after that may take a while.
+            string proc = "/proc/" + Regex.Match(started, @"PID\s+:\s+(\d+)").Groups[1].Value;
+            Assert.True(Collector.WaitFor(() => !Directory.Exists(proc), 60));
         }
 
         private string Sc(params string[] words)
