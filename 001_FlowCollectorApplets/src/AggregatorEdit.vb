@@ -187,11 +187,12 @@ Public Class AggregatorEdit
         Dim configfile As String = System.IO.Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder(), "fc2.xml")
         Dim fc2conf As FlowCollectorConfig = New FlowCollectorConfig
         Try
-            ' If reading throws, the new default instance is kept, and every other setting in
-            ' the file is then written back with its default value.
+            ' A missing file gives the defaults. A file that cannot be read is left as it is, as
+            ' writing defaults over it would lose every other setting in it.
             fc2conf = Serializer.FromXMLFile(Of FlowCollectorConfig)(fc2conf, configfile)
-        Catch
-            'If error return default configuration
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Exit Sub
         End Try
 
         Dim cfg As StandaloneAggregatorConfiguration = New StandaloneAggregatorConfiguration
@@ -219,7 +220,7 @@ Public Class AggregatorEdit
 
         ' The reload signal is sent and mChanged cleared only after the file is written.
         If Serializer.ToXMLFile(Of FlowCollectorConfig)(fc2conf, configfile) = False Then
-            MessageBox.Show(String.Format("Error writing configuration to file {0}.", "Configuration"))
+            MessageBox.Show(String.Format("Error writing configuration to file {0}.", configfile))
         Else : ServiceInstallerAPI.ServiceSendSignal("fc2", 129)
             mChanged = False
 

@@ -367,11 +367,11 @@ Public Class IPCollectorEdit
 
     Private Sub KeyDigitOnlyKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtMaxLogSize.KeyPress
         With e
-            ' Only the digits 0 to 9 (codes 48 to 57) are accepted. Backspace (code 8) is let
-            ' through so the user can still correct.
+            ' Only the digits 0 to 9 (codes 48 to 57) are accepted. Backspace (code 8) and the
+            ' delete character (code 127) are let through so the user can still correct.
             If Asc(.KeyChar) < 48 OrElse Asc(.KeyChar) > 57 Then .Handled = True
             If Asc(.KeyChar) = 8 Then e.Handled = False
-            If e.KeyChar = Chr(Keys.Delete) Then e.Handled = False
+            If e.KeyChar = ChrW(127) Then e.Handled = False
         End With
     End Sub
     Private Sub UnicodeKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtLogsFolder.KeyPress

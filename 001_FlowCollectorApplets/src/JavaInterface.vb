@@ -129,8 +129,10 @@ Public Class SQLLogin
             ' OpenSubKey returns Nothing when the key is missing. The resulting exception is
             ' swallowed, so a missing key or any other failure leaves the language call unmade. If
             ' the key exists but has no default value, "en" is used.
-            Dim culture As String = Registry.LocalMachine.OpenSubKey("SOFTWARE\QuataRo\Tariscope", False).GetValue(String.Empty, "en", RegistryValueOptions.None).ToString()
-            MyServices2.GetXInstance().ChangeUICulture(culture)
+            Using key As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\QuataRo\Tariscope", False)
+                Dim culture As String = key.GetValue(String.Empty, "en", RegistryValueOptions.None).ToString()
+                MyServices2.GetXInstance().ChangeUICulture(culture)
+            End Using
         Catch
         End Try
     End Sub
@@ -256,6 +258,14 @@ Public Class SQLLogin
         mVbDialog.ConnectionInfo.Password = String.Empty
         mConnectionStringNoPassWord = mVbDialog.ConnectionInfo.ConnectionString
         mSavePassword = mVbDialog.RememberPassword
+
+        ' The extra rows go again, so that the next call adds them to the dialog as Create made it.
+        For Each extra As Panel In New Panel() {lblXtra, AutoConnectPanel}
+            If extra IsNot Nothing Then
+                mVbDialog.LayoutTable.Controls.Remove(extra)
+                mVbDialog.Height -= extra.Height + mVbDialog.LayoutTable.Margin.Top + mVbDialog.LayoutTable.Margin.Bottom
+            End If
+        Next
 
         Return MyResult
 

@@ -20,9 +20,9 @@ Public Class ListViewState
         Dim NormalFileName As String = IO.Path.Combine(CollectorCommonPath.GetCollectorLocalFolder(), Name & ".xml")
         ' FileMode.Open throws when no file was saved yet, and both RestoreOrder versions catch
         ' it, so the list keeps its current layout.
-        Dim NormalStream As New IO.FileStream(NormalFileName, IO.FileMode.Open)
-        FromFile = CType(NormalDeserializer.Deserialize(NormalStream), ListViewState)
-        NormalStream.Dispose()
+        Using NormalStream As New IO.FileStream(NormalFileName, IO.FileMode.Open)
+            FromFile = CType(NormalDeserializer.Deserialize(NormalStream), ListViewState)
+        End Using
     End Function
 
     Public Sub SaveOrder(ByVal lv As System.Windows.Forms.ListView)
@@ -128,6 +128,8 @@ Public Class ListViewState
                 listView.Items.Add(itm)
             Loop
         Catch ex As Exception
+            ' A failed read reaches the caller, so a partly filled list is not taken as complete.
+            Throw
         Finally
             ' Runs even when reading fails, so the list always resumes drawing.
             listView.EndUpdate()

@@ -78,7 +78,8 @@ Public Class ServicesController
             ' Add the privilege before continuing with the install
             Dim permissiongranted = WindowsAccountRights.SetLogonAsServicePrivelege(UserAccountBox.Text)
 
-            ServiceInstallerAPI.InstallService(vvCommandLine, vvLongDescription, vvInstallAccount, Nothing, Nothing, Nothing)
+            ' Without the system account the service runs under the account and password typed in.
+            ServiceInstallerAPI.InstallService(vvCommandLine, vvLongDescription, vvInstallAccount, If(SystemAccountCheck.Checked, Nothing, UserAccountBox.Text), If(SystemAccountCheck.Checked, Nothing, UserPasswordBox.Text), Nothing)
 
         End If
     End Sub

@@ -316,7 +316,7 @@ Public Class ServicesLogEdit
 
             If .ShowDialog = DialogResult.OK Then
                 Try
-                    txtLog.SaveFile(.FileName)
+                    txtLog.SaveFile(.FileName, RichTextBoxStreamType.PlainText)
                 Catch ex As Exception
                     MsgBox(ex.Message)
                 End Try

@@ -60,6 +60,29 @@ Public Class AppletsTests
         Return page.Controls.Find(name, True)(0)
     End Function
 
+    Private Shared Iterator Function All(parent As Control) As IEnumerable(Of Control)
+        For Each child As Control In parent.Controls
+            Yield child
+            For Each grandChild In All(child)
+                Yield grandChild
+            Next
+        Next
+    End Function
+
+    ''' <summary>Runs show; the first modal dialog that it opens is handed to answer, which closes it.</summary>
+    Private Shared Sub WithDialog(show As Action, answer As Action(Of Form))
+        Using poll As New Timer With {.Interval = 100}
+            AddHandler poll.Tick, Sub()
+                                      Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal AndAlso f.IsHandleCreated)
+                                      If dialog Is Nothing Then Return
+                                      poll.Stop()
+                                      answer(dialog)
+                                  End Sub
+            poll.Start()
+            show()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SettingsPage_SavesTheEditedValuesAndKeepsTheFlowSources()
         Dim config As New FlowCollectorConfig With {.Ports = "2055", .MaxBinFileSize = 5 * 1048576L}
@@ -99,6 +122,20 @@ Public Class AppletsTests
         Assert.Equal(300, saved.DatabaseFlushInterval)
         Dim options = Serializer.FromXML(Of StandaloneAggregatorConfiguration)(New StandaloneAggregatorConfiguration, saved.AggregatorSpecialOptions)
         Assert.Equal({field}, options.AggregateKeyFields.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub AggregationPage_AnUnreadableFileIsLeftAsItIs()
+        File.WriteAllText(AggregatorFile, "<FlowCollectorConfig")
+        Dim page = Open(Of AggregatorEdit)("SETT_AGGREGATOR")
+        Box(page, "txtDatabaseSaveInterval").Text = "300"
+        Dim told As Boolean = False
+        WithDialog(Sub() page.ToolbarPressed("SAVE"), Sub(d)
+                                                           told = True
+                                                           d.Close()
+                                                       End Sub)
+        Assert.True(told)
+        Assert.Equal("<FlowCollectorConfig", File.ReadAllText(AggregatorFile))
     End Sub
 
     <Fact>
@@ -170,6 +207,21 @@ Public Class AppletsTests
         Assert.StartsWith("Provider=SQLOLEDB.1;Data Source=srv;Initial Catalog=flows;User ID=collector;Password=pw", ado)
         login.FromAdo(ado)
         Assert.Equal("Data Source=srv;User Id=collector;Password=pw;Encrypt=;Initial Catalog=flows;TrustServerCertificate=;", login.ConnectionString)
+    End Sub
+
+    <Fact>
+    Public Sub SQLLogin_ShownTwice_AddsItsExtraRowsOnce()
+        Dim login As New SQLLogin With {.DriverVisible = True, .AutoConnectVisible = True}
+        login.Create("Data Source=127.0.0.1,1;Initial Catalog=flows;User ID=collector;Password=pw")
+        Dim seen As New List(Of String)
+        For i = 1 To 2
+            WithDialog(Sub() login.ShowDialog(), Sub(d)
+                                                     seen.Add(d.Height & "/" & All(d).OfType(Of ComboBox)().Count() & "/" & All(d).OfType(Of CheckBox)().Count())
+                                                     d.DialogResult = DialogResult.Cancel
+                                                 End Sub)
+        Next
+        login.Dispose()
+        Assert.Equal(seen(0), seen(1))
     End Sub
 
     <Fact>

@@ -78,6 +78,20 @@ Public Class ServiceControlTests
         Assert.Equal({True, False, True}, Links(page))
     End Sub
 
+    <Fact>
+    Public Sub Install_WithoutTheSystemAccount_TakesTheAccountTypedIn()
+        Dim page As New ServicesController With {.Dock = DockStyle.Fill}
+        m_Form.Controls.Add(page)
+        m_Form.Show()
+        page.Init(New TestHost)
+        CType(page, IManagementApplet).Show(PageKey)
+        CType(Find(page, "chkSystemAccount"), CheckBox).Checked = False
+        Find(page, "txtUserAccount").Text = "collector"
+        Find(page, "txtUserPassword").Text = "secret"
+        Click(Find(page, "lnkInstall"))
+        Assert.Equal("collector", ServiceInstallerAPI.GetServiceUsername(Name))
+    End Sub
+
     ''' <summary>Enabled of the install, start and configure links after the page's refresh button.</summary>
     Private Shared Function Links(page As ServicesController) As Boolean()
         page.ToolbarPressed("1583228498")
