@@ -104,9 +104,10 @@ Public Class TextBoxIP
 
                     ElseIf Char.IsDigit(e.KeyChar) Then
                         ' Builds the text as it would be after this keystroke replaces the
-                        ' selection, then allows "/" plus at most two digits, up to 32.
+                        ' selection, then allows "/" plus at most two digits, up to 32. A digit
+                        ' before the slash, or over the whole text, leaves no number after it.
                         Dim tempstr As String = Me.Text.Substring(0, Me.SelectionStart) & e.KeyChar.ToString & Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
-                        If CInt(tempstr.Substring(1)) > 32 OrElse tempstr.Length > 3 Then
+                        If Not IsNumeric(tempstr.Substring(1)) OrElse CInt(tempstr.Substring(1)) > 32 OrElse tempstr.Length > 3 Then
                             e.Handled = True
                         End If
                     Else
@@ -224,7 +225,8 @@ Public Class TextBoxIP
 
                     If strs.Length > 4 Then Return False
                     If NeedCompleted And strs.Length <> 4 Then Return False
-                    ' A 255 is accepted only before the first octet that is not 255.
+                    ' A 255 is accepted only before the first octet that is not 255, and after that
+                    ' octet only 0.
                     Dim check255 As Boolean = True
 
                     For Each str In strs
@@ -235,6 +237,7 @@ Public Class TextBoxIP
                             If str = "255" Then
                                 If Not check255 Then Return False
                             Else
+                                If Not check255 AndAlso str <> "0" Then Return False
                                 check255 = False
                             End If
                         End If

@@ -52,6 +52,16 @@ Public Class TextBoxIPTests
     End Sub
 
     <Fact>
+    Public Sub MaskDigitWithNoNumberAfterTheSlashIsRefused()
+        Dim box As New Box With {.Style = TextBoxIP.enumContentStyle.ipv4Mask}
+        box.Type("/24")
+        box.Select(0, 0)
+        Assert.Equal("/24", box.Type("5"))
+        box.SelectAll()
+        Assert.Equal("/24", box.Type("5"))
+    End Sub
+
+    <Fact>
     Public Sub SlashMaskBecomesDottedOnLeave()
         Assert.Equal("255.255.255.0", New Box With {.Style = TextBoxIP.enumContentStyle.ipv4Mask}.LeaveWith("/24"))
         Assert.Equal("0.0.0.0", New Box With {.Style = TextBoxIP.enumContentStyle.ipv4Mask}.LeaveWith("/0"))
@@ -65,6 +75,7 @@ Public Class TextBoxIPTests
     <InlineData(TextBoxIP.enumContentStyle.ipv4Mask, "255.255.240.0", True)>
     <InlineData(TextBoxIP.enumContentStyle.ipv4Mask, "255.0.255.0", False)>
     <InlineData(TextBoxIP.enumContentStyle.ipv4Mask, "255.255.255.1", False)>
+    <InlineData(TextBoxIP.enumContentStyle.ipv4Mask, "255.254.254.0", False)>
     <InlineData(TextBoxIP.enumContentStyle.ipv4Mask, "/24", True)>
     <InlineData(TextBoxIP.enumContentStyle.ipv4Mask, "/33", False)>
     Public Sub IsValidRules(ByVal style As TextBoxIP.enumContentStyle, ByVal text As String, ByVal valid As Boolean)
