@@ -106,11 +106,11 @@ Friend Class SQLConnectionHelper
     ''' </summary>
     ''' <returns>List of Servers</returns>
     Public Shared Function EnumerateLocalServers() As List(Of String)
-        Dim reg As RegistryKey
         Dim results() As String
 
-        reg = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server")
-        results = reg.GetValue("InstalledInstances")
+        Using reg As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server")
+            results = reg.GetValue("InstalledInstances")
+        End Using
 
         EnumerateLocalServers = New List(Of String)
 

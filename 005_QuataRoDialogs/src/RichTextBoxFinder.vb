@@ -21,8 +21,8 @@ Public Class RichTextBoxFinder : Implements System.IDisposable
 
     Public Sub Show(ByVal parentForm As Form)
         ' Handlers are attached only when the form is created, so repeated Show calls add no
-        ' second search handler.
-        If _Find Is Nothing Then
+        ' second search handler. A closed dialog is disposed, so a new one is made.
+        If _Find Is Nothing OrElse _Find.IsDisposed Then
             _Find = New frmFind
             AddHandler _Find.cmdFind.Click, AddressOf cmdFind_Click
             AddHandler _Find.cmdClose.Click, AddressOf cmdClose_Click

@@ -34,6 +34,18 @@ Public Class FindDialogTests
     End Sub
 
     <Fact>
+    Public Sub ShowsAgainAfterItWasClosed()
+        Using host As New Form, box As New RichTextBox With {.Text = "alpha"}, finder As New RichTextBoxFinder(box)
+            host.Controls.Add(box)
+            host.Show()
+            finder.Show(host)
+            Application.OpenForms.OfType(Of frmFind)().Single().cmdClose.PerformClick()
+            finder.Show(host)
+            Assert.True(Application.OpenForms.OfType(Of frmFind)().Single().Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MatchesCase()
         Assert.Equal({5}, Find("Beta beta", 0, SearchDirectionHint.Down, Sub(d) d.chkMatchCase.Checked = True, "beta"))
     End Sub

@@ -10,8 +10,8 @@ Namespace SQLConnect
 #Region "Private Members"
 
         ''' <summary>
-        ''' Splits the string on ';'. Keys compare case-insensitively and are not trimmed. A
-        ''' duplicate key throws in Add, and the catch returns the pairs collected before it.
+        ''' Splits the string on ';'. Keys compare case-insensitively; keys and values are trimmed.
+        ''' A repeated key keeps its last value.
         ''' </summary>
         Private Shared Function ADOConnectionStringParser(ByVal connectionString As String) As Dictionary(Of String, String)
             Dim pairs As New Dictionary(Of String, String)(StringComparer.InvariantCultureIgnoreCase)
@@ -27,7 +27,7 @@ Namespace SQLConnect
                     If chunk.Trim.Length > 0 AndAlso idx > 0 Then
                         ' The value is everything after the first '=', so "Password=a=b" gives
                         ' "a=b".
-                        pairs.Add(chunk.Substring(0, idx), chunk.Substring(idx + 1))
+                        pairs(chunk.Substring(0, idx).Trim) = chunk.Substring(idx + 1).Trim
                     End If
                 Next
             Catch
@@ -46,43 +46,46 @@ Namespace SQLConnect
             Dim connstr As String
             Dim pairs As Dictionary(Of String, String) = ADOConnectionStringParser(ConnectionString)
 
-            ' In this branch the indexer needs Data Source, User ID, Password, Encrypt and
-            ' TrustServerCertificate; a missing one throws KeyNotFoundException.
-            If Not pairs.ContainsKey("Initial Catalog") OrElse pairs("Initial Catalog").Length = 0 Then
-                'handle a missing Initial Catalog
-                connstr = "Data Source=" & pairs("Data Source") & ";User Id=" & pairs("User ID") & ";Password=" & pairs("Password") & ";"
+            ' TryGetValue sets a missing key's variable to Nothing, which concatenates as
+            ' empty text.
+            Dim i As String = String.Empty
+            Dim s As String = String.Empty
+            Dim u As String = String.Empty
+            Dim p As String = String.Empty
+            Dim e As String = String.Empty
+            Dim t As String = String.Empty
+            Dim w As String = Nothing
+            pairs.TryGetValue("Data Source", s)
+            pairs.TryGetValue("User ID", u)
+            pairs.TryGetValue("Password", p)
+            pairs.TryGetValue("Encrypt", e)
+            pairs.TryGetValue("Initial Catalog", i)
+            pairs.TryGetValue("TrustServerCertificate", t)
+            ' SSPI is Windows authentication, True in SqlClient's words; True or False stays as it is.
+            If pairs.TryGetValue("Integrated Security", w) AndAlso String.Compare(w, "SSPI", True) = 0 Then w = "True"
 
-                ' A missing or SSPI value gives True only when Data Source is empty. Any other
-                ' value gives True.
-                If Not pairs.ContainsKey("Integrated Security") OrElse pairs("Integrated Security") = "SSPI" Then
-                    If pairs("Data Source") = String.Empty Then
+            If String.IsNullOrEmpty(i) Then
+                'handle a missing Initial Catalog
+                connstr = "Data Source=" & s & ";User Id=" & u & ";Password=" & p & ";"
+
+                ' A missing value gives True only when Data Source is empty.
+                If w Is Nothing Then
+                    If String.IsNullOrEmpty(s) Then
                         connstr &= "Integrated Security=True;"
                     Else
                         connstr &= "Integrated Security=False;"
                     End If
                 Else
-                    connstr &= "Integrated Security=True;"
+                    connstr &= "Integrated Security=" & w & ";"
                 End If
 
-                connstr &= "Encrypt=" & pairs("Encrypt") & ";TrustServerCertificate=" & pairs("TrustServerCertificate") & ";"
+                connstr &= "Encrypt=" & e & ";TrustServerCertificate=" & t & ";"
             Else
-                ' TryGetValue sets a missing key's variable to Nothing, which concatenates as
-                ' empty text.
-                Dim i As String = String.Empty
-                Dim s As String = String.Empty
-                Dim u As String = String.Empty
-                Dim p As String = String.Empty
-                Dim e As String = String.Empty
-                Dim t As String = String.Empty
-                pairs.TryGetValue("Data Source", s)
-                pairs.TryGetValue("User ID", u)
-                pairs.TryGetValue("Password", p)
-                pairs.TryGetValue("Encrypt", e)
-                pairs.TryGetValue("Initial Catalog", i)
-                pairs.TryGetValue("TrustServerCertificate", t)
                 ' For example, "Data Source=srv;Initial Catalog=db" gives "Data Source=srv;User
                 ' Id=;Password=;Encrypt=;Initial Catalog=db;TrustServerCertificate=;".
                 connstr = "Data Source=" & s & ";User Id=" & u & ";Password=" & p & ";Encrypt=" & e & ";Initial Catalog=" & i & ";TrustServerCertificate=" & t & ";"
+                ' Windows authentication stays, or SqlClient would log in with the empty user.
+                If w IsNot Nothing Then connstr &= "Integrated Security=" & w & ";"
             End If
             Return connstr
         End Function
@@ -99,18 +102,18 @@ Namespace SQLConnect
             ' The builder throws ArgumentException on an unknown keyword, so the input must be
             ' SqlClient-style.
             Dim pairs = New Data.SqlClient.SqlConnectionStringBuilder(ConnectionString)
-            ' Assigning the property puts the Asynchronous Processing key into ConnectionString,
-            ' where the Replace calls look for it.
+            ' Assigning the property puts the Asynchronous Processing key at the end of
+            ' ConnectionString, where the Replace calls look for it.
             pairs.AsynchronousProcessing = False
 
             ' --> turn off asynchronous processing
             If Driver = enumDatabaseDriver.SQLOLEDB Then
                 ' Replace is case-sensitive and runs in order on the builder text. The ODBC
                 ' default renames keys, for example Data Source=srv to Server=srv.
-                Return "Provider=SQLOLEDB.1;" & pairs.ConnectionString.Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", "User ID=").Replace("Asynchronous Processing=False;", String.Empty)
+                Return "Provider=SQLOLEDB.1;" & pairs.ConnectionString.Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", "User ID=").Replace(";Asynchronous Processing=False", String.Empty)
             ElseIf Driver = enumDatabaseDriver.SQLNCLI Then
-                Return "Provider=SQLNCLI10.1;" & pairs.ConnectionString.Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", "User ID=").Replace("Asynchronous Processing=False;", String.Empty)
-            Else : Return "Driver={SQL Server Native Client 10.0};" & pairs.ConnectionString.Replace("Data Source", "Server").Replace("Initial Catalog", "Database").Replace("Trusted Security", "Trusted_Connection").Replace("=SSPI", "=Yes").Replace("Password=", "Pwd=").Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", String.Empty).Replace("Asynchronous Processing=False;", String.Empty)
+                Return "Provider=SQLNCLI10.1;" & pairs.ConnectionString.Replace("Integrated Security=SSPI;", String.Empty).Replace("User Id=", "User ID=").Replace(";Asynchronous Processing=False", String.Empty)
+            Else : Return "Driver={SQL Server Native Client 10.0};" & pairs.ConnectionString.Replace("Data Source", "Server").Replace("Initial Catalog", "Database").Replace("Trusted Security", "Trusted_Connection").Replace("=SSPI", "=Yes").Replace("Password=", "Pwd=").Replace("Integrated Security=SSPI;", String.Empty).Replace("User ID=", "Uid=").Replace(";Asynchronous Processing=False", String.Empty)
             End If
         End Function
 #End Region

@@ -66,7 +66,7 @@ Public NotInheritable Class VDialogSound
             ' Created on first use and cached. There is no locking, so concurrent first calls may
             ' each create one and the last assignment wins.
             If sndDefault Is Nothing Then
-                sndDefault = New VDialogSound("Default")
+                sndDefault = New VDialogSound(".Default")
             End If
 
             Return sndDefault
