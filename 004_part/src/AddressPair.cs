@@ -10,6 +10,8 @@ public struct AddressPair
 
 	public override bool Equals(object obj)
 	{
+		if (!(obj is AddressPair))
+			return false;
 		AddressPair other = (AddressPair)obj;
 		return SecondaryId == other.SecondaryId && PrimaryId == other.PrimaryId;
 	}

@@ -46,14 +46,14 @@ public abstract class CollectorBase
 	}
 
 	/// <summary>
-	/// Reads the field once into the null check and again in the call, so a concurrent removal
-	/// between the two can leave it null.
+	/// Reads the field once, so a concurrent removal cannot leave a null to call.
 	/// </summary>
 	public void RaiseChanged()
 	{
-		if (this.changed != null)
+		ChangedHandler handler = this.changed;
+		if (handler != null)
 		{
-			this.changed(this, new MessageEventArgs(""));
+			handler(this, new MessageEventArgs(""));
 		}
 	}
 

@@ -42,35 +42,39 @@ public sealed class DeviceChecker
     public int FindOrInsert(string name, System.Data.SqlClient.SqlConnection cn)
     {
         int num = -1;
-        foreach (ItemInfo cache in this.items)
+        // Under the lock that Reload takes, so a reload never clears the list under this search.
+        lock (this.items)
         {
-            if ((cache.GetTitle() == name) && (cache.GetSize() == -3))
+            foreach (ItemInfo cache in this.items)
             {
-                num = cache.GetNumber();
-                break;
+                if ((cache.GetTitle() == name) && (cache.GetSize() == -3))
+                {
+                    num = cache.GetNumber();
+                    break;
+                }
             }
-        }
-        if (num == -1)
-        {
-            try
+            if (num == -1)
             {
-                SqlCommand command = new SqlCommand("dbo.Procedure_FS_AddAgent", cn);
-                command.CommandType = CommandType.StoredProcedure;
-                command.Parameters.Add(new SqlParameter("@Name", SqlDbType.VarChar, 150));
-                command.Parameters["@Name"].Value = name;
-                command.Parameters.Add(new SqlParameter("@Direction", SqlDbType.Int));
-                command.Parameters["@Direction"].Value = -3;
-                command.Parameters.Add(new SqlParameter("@ID", SqlDbType.Int));
-                command.Parameters["@ID"].Direction = ParameterDirection.ReturnValue;
-                command.ExecuteNonQuery();
-                num = Convert.ToInt32(command.Parameters["@ID"].Value);
-                // Caching the new row means the next call with the same name finds it instead of
-                // inserting it again.
-                this.items.Add(new ItemInfo(num, name, 1, -3, false, 0));
-            }
-            catch (Exception exception)
-            {
-                Logger.Exception("AgentConfig: Caught exception in structured parameters initialization", exception);
+                try
+                {
+                    SqlCommand command = new SqlCommand("dbo.Procedure_FS_AddAgent", cn);
+                    command.CommandType = CommandType.StoredProcedure;
+                    command.Parameters.Add(new SqlParameter("@Name", SqlDbType.VarChar, 150));
+                    command.Parameters["@Name"].Value = name;
+                    command.Parameters.Add(new SqlParameter("@Direction", SqlDbType.Int));
+                    command.Parameters["@Direction"].Value = -3;
+                    command.Parameters.Add(new SqlParameter("@ID", SqlDbType.Int));
+                    command.Parameters["@ID"].Direction = ParameterDirection.ReturnValue;
+                    command.ExecuteNonQuery();
+                    num = Convert.ToInt32(command.Parameters["@ID"].Value);
+                    // Caching the new row means the next call with the same name finds it instead of
+                    // inserting it again.
+                    this.items.Add(new ItemInfo(num, name, 1, -3, false, 0));
+                }
+                catch (Exception exception)
+                {
+                    Logger.Exception("AgentConfig: Caught exception in structured parameters initialization", exception);
+                }
             }
         }
         return num;

@@ -12,9 +12,9 @@ internal sealed class ExitTimer : IDisposable
     public void Start()
     {
         var rand = new Random();
-        // The delay is between 0 and 4999 ms, and a 0 ms interval makes the Timer constructor
+        // The delay is between 1 and 4999 ms, as a 0 ms interval makes the Timer constructor
         // throw. The timer auto-resets, but the first tick already ends the process.
-        timer = new System.Timers.Timer(rand.Next(5000));
+        timer = new System.Timers.Timer(rand.Next(1, 5000));
         timer.Elapsed += new ElapsedEventHandler(OnElapsed);
         timer.Start();
 

@@ -17,6 +17,9 @@ public sealed class FlowAggregator : CollectorBase
 
 	private Dictionary<FlowKey, FlowRecord> buffer = new Dictionary<FlowKey, FlowRecord>();
 
+	/// <summary>Guards buffer; the dictionary itself is swapped by FlushBuffer, so it cannot be the lock.</summary>
+	private readonly object bufferLock = new object();
+
 	private Thread processThread;
 
 	private ManualResetEvent stopEvent;
@@ -61,7 +64,7 @@ public sealed class FlowAggregator : CollectorBase
 				if ((records = storage.GetRecords()) != null && records.Count > 0)
 				{
 					Logger.Debug("Process records: ", records.Count);
-					lock (buffer)
+					lock (bufferLock)
 					{
 						foreach (FlowRecord item in records)
 						{
@@ -146,7 +149,7 @@ public sealed class FlowAggregator : CollectorBase
 							buffer.Add(key, item);
 							// FlushBuffer takes the buffer lock again. This thread already holds
 							// it, and Monitor locks are reentrant, so the swap happens here
-							// without deadlock.
+							// without deadlock; the records after it go to the new buffer.
 							if (buffer.Count > GetConfig().MaxRecordsInBuffer)
 							{
 								Logger.Warning(string.Format("MaxRecordsInBuffer threshold exceeded, {0}", buffer.Count));
@@ -177,16 +180,17 @@ public sealed class FlowAggregator : CollectorBase
 			flushTimer.Dispose();
 			flushTimer = null;
 		}
-		// Pending records and usage totals are written out before the processor thread is joined;
-		// the tracker's timers stop first, as the flush timer did.
-		FlushBuffer();
-		usageTracker.Stop();
-		usageTracker.FlushAll();
+		// The processor thread is joined first, as it may still be merging its last records;
+		// then pending records and usage totals are written out, the tracker's timers stopped
+		// first, as the flush timer was.
 		if (processThread != null)
 		{
 			stopEvent.Set();
 			processThread.Join();
 		}
+		FlushBuffer();
+		usageTracker.Stop();
+		usageTracker.FlushAll();
 		return true;
 	}
 
@@ -208,6 +212,11 @@ public sealed class FlowAggregator : CollectorBase
 			// alongside the processor thread.
 			flushTimer = new Timer(OnFlushTimer, null, GetConfig().DatabaseFlushInterval, GetConfig().DatabaseFlushInterval);
 			running = true;
+			// A thread runs once, so each start gets a new one.
+			processThread = new Thread(ProcessLoop)
+			{
+				Name = "Processor"
+			};
 			processThread.Start();
 			return true;
 		}
@@ -280,7 +289,7 @@ public sealed class FlowAggregator : CollectorBase
 			Dictionary<FlowKey, FlowRecord> pending;
 			// Swapping in a new dictionary lets the processor keep merging while the old one is
 			// written on its own thread. Overlapping flushes each write a separate dictionary.
-			lock (buffer)
+			lock (bufferLock)
 			{
 				pending = buffer;
 				buffer = new Dictionary<FlowKey, FlowRecord>();
@@ -388,7 +397,7 @@ public sealed class FlowAggregator : CollectorBase
 	{
 		try
 		{
-			SqlConnection sqlConnection = new SqlConnection(GetConfig().ConnectionString);
+			using SqlConnection sqlConnection = new SqlConnection(GetConfig().ConnectionString);
 			sqlConnection.Open();
 			Logger.Status("checkConnection", string.Format("DataBase connection: DataSource ='{0}' ServerVersion='{1}'  Database='{2}'", sqlConnection.DataSource, sqlConnection.ServerVersion, sqlConnection.Database));
 		}
@@ -414,7 +423,8 @@ public sealed class FlowAggregator : CollectorBase
 				// Column 1 holds the template id and column 0 holds the XML listing the interface
 				// addresses.
 				int @int = sqlDataReader.GetInt32(1);
-				string @string = sqlDataReader.GetString(0);
+				// A device without an address list (NULL) is skipped like an empty one.
+				string @string = sqlDataReader.IsDBNull(0) ? null : sqlDataReader.GetString(0);
 				try
 				{
 					if (string.IsNullOrEmpty(@string))
@@ -426,14 +436,20 @@ public sealed class FlowAggregator : CollectorBase
 					XmlNodeList elementsByTagName = xmlDocument.GetElementsByTagName("IP_ADDRESS");
 					foreach (XmlNode item in elementsByTagName)
 					{
-						// A duplicate address throws here. The empty catch then skips the rest of
-						// that row's addresses.
+						// An address that an earlier device already has keeps that device's
+						// template; the rest of this row's addresses still load.
+						if (exporterTemplates.ContainsKey(item.InnerText))
+						{
+							Logger.Warning(string.Format("Address '{0}' of template {1} already belongs to template {2}", item.InnerText, @int, exporterTemplates[item.InnerText]));
+							continue;
+						}
 						exporterTemplates.Add(item.InnerText, @int);
 						Logger.Debug(item.InnerText + " => " + @int);
 					}
 				}
-				catch
+				catch (Exception e)
 				{
+					Logger.Exception(e);
 				}
 			}
 			if (exporterTemplates.Count == 0)

@@ -243,9 +243,11 @@ public sealed class FlowCollector2
 							flowSource.Description = string.Empty;
 							flowSource.IsActive = false;
 							flowSources.Add(flowSource);
-							if (statusChanged != null)
+							// Read once, so a handler removed meanwhile cannot leave a null to call.
+							EventHandler changed = statusChanged;
+							if (changed != null)
 							{
-								statusChanged(this, new EventArgs());
+								changed(this, new EventArgs());
 							}
 						}
 						// The bin writer and its stream are swapped during rotation, so every
@@ -305,9 +307,8 @@ public sealed class FlowCollector2
 						}
 						ParsePacket(packet.Data, packet.DataLength, iPEndPoint.Address, storage);
 						// Only the record aggregator streams text to clients; the broadcaster is
-						// created only for that type, though CreateBroadcaster can still return
-						// null when accepting fails.
-						if (GetConfig().AggregateType != IPCollector.FlowCollectorConfig.AggregatorTypeEnum.RecordAggregator)
+						// created only for that type, and is null when it could not start.
+						if (GetConfig().AggregateType != IPCollector.FlowCollectorConfig.AggregatorTypeEnum.RecordAggregator || broadcaster == null)
 						{
 							return;
 						}
@@ -336,8 +337,9 @@ public sealed class FlowCollector2
 				});
 				collectors.Add(collector);
 			}
-			catch
+			catch (Exception ex)
 			{
+				Logger.CriticalError<string>(StringCache.GetString(888333567), portText, ex.Message);
 			}
 		}
 		List<string> list4 = new List<string>();
@@ -447,7 +449,8 @@ public sealed class FlowCollector2
 
 	/// <summary>
 	/// Closes the previous stream, builds a new time-stamped file name and resets the size counter
-	/// before opening the stream for the current compression mode.
+	/// before opening the stream for the current compression mode. A file of that name is appended
+	/// to, so a rotation within the same timestamp keeps what it holds.
 	/// </summary>
 	private Stream OpenBinStream(Stream previous, ref string fileName)
 	{
@@ -462,7 +465,7 @@ public sealed class FlowCollector2
 		switch (compressionMode)
 		{
 		case IPCollector.FlowCollectorConfig.CompressionModeEnum.none:
-			return new FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Write, FileShare.Read);
+			return new FileStream(fileName, FileMode.Append, FileAccess.Write, FileShare.Read);
 		case IPCollector.FlowCollectorConfig.CompressionModeEnum.zip:
 		{
 			ZipOutputStream zipOutputStream = new ZipOutputStream(fileName);
@@ -473,11 +476,11 @@ public sealed class FlowCollector2
 		}
 		case IPCollector.FlowCollectorConfig.CompressionModeEnum.gzip:
 		{
-			GZipStream result = new GZipStream(new FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Write, FileShare.Read), CompressionMode.Compress, false);
+			GZipStream result = new GZipStream(new FileStream(fileName, FileMode.Append, FileAccess.Write, FileShare.Read), CompressionMode.Compress, false);
 			return result;
 		}
 		default:
-			return new FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Write, FileShare.Read);
+			return new FileStream(fileName, FileMode.Append, FileAccess.Write, FileShare.Read);
 		}
 	}
 

@@ -36,6 +36,7 @@ public sealed class FlowCollectorService : ServiceBase
     private string m_ServiceName;
     private ExitTimer m_ExitTimer = new ExitTimer();
     private ManualResetEvent m_evExit = new ManualResetEvent(false);
+    private bool m_Paused;
 
     public FlowCollectorService(string id)
     {
@@ -209,6 +210,7 @@ public sealed class FlowCollectorService : ServiceBase
         try { RequestAdditionalTime(3000); } catch (NotImplementedException) { }
         m_FlowsAggregator.Stop();
         m_Aggregator.CanStart();
+        m_Paused = true;
         Logger.Status(Labels.GetLabel19());
     }
 
@@ -222,6 +224,7 @@ public sealed class FlowCollectorService : ServiceBase
             ApplyColectorSettings();
             m_FlowsAggregator.Start();
             m_Aggregator.CanCollect();
+            m_Paused = false;
             Logger.Status(Labels.GetLabel21());
         }
         catch (Exception ex)
@@ -257,8 +260,9 @@ public sealed class FlowCollectorService : ServiceBase
 
             LoadConfigFile();
 
-            // Always true, so every reload restarts the flow aggregator.
-            bool isRunning = true;
+            // A paused service stays paused: its collectors start again on continue, which reads
+            // the config anew.
+            bool isRunning = !m_Paused;
 
             ApplyCollectorConfiguration();
 
@@ -272,9 +276,12 @@ public sealed class FlowCollectorService : ServiceBase
 
             // A new aggregator object replaces the old one: the old one is stopped first (its
             // thread would keep the process after OnStop) and the new one started.
-            m_Aggregator.CanStart();
-            CreateAggregator();
-            m_Aggregator.CanCollect();
+            if (isRunning)
+            {
+                m_Aggregator.CanStart();
+                CreateAggregator();
+                m_Aggregator.CanCollect();
+            }
 
             Logger.Status(Labels.GetLabel15());
         }
@@ -322,13 +329,13 @@ public sealed class FlowCollectorService : ServiceBase
         {
             m_CollectorConfig = SerializeExtensions.Serializer.FromXMLFile<FlowCollectorConfig>(m_CollectorConfig, m_ConfigurationPath);
             m_CollectorConfig.ServiceID = m_ServiceName; //Update Service Name
-            // This needs at least one command-line argument; with none, the index throws, and the
-            // catch keeps the default config.
-            m_CollectorConfig.IsFileProcessing = Environment.GetCommandLineArgs()[1] == AppInfo.ServiceTypeFile() ? true : false;
+            // Without command-line arguments this is no file processing.
+            m_CollectorConfig.IsFileProcessing = Environment.GetCommandLineArgs().Length > 1 && Environment.GetCommandLineArgs()[1] == AppInfo.ServiceTypeFile() ? true : false;
             PathHelpers.EnsurePathExists(m_CollectorConfig.BinLogPath);
         }
-        catch
+        catch (Exception ex)
         {
+            Logger.Exception(ex);
             if (m_ServiceName == StringCache.GetString(888324813))
             {
                 m_CollectorConfig.ConnectionString = StringCache.GetString(888324829);

@@ -90,8 +90,9 @@ public sealed class RecordCounter
     public int GetInterfaceIndex(int id)
     {
         int result = -1;
-        // TryGetValue overwrites the -1 on a miss, so unknown ids return 0.
-        cacheIN.TryGetValue(id, out result);
+        // Unknown ids return -1.
+        if (!cacheIN.TryGetValue(id, out result))
+            result = -1;
         return result;
     }
 

@@ -13,6 +13,8 @@ using QuataRo.FlowCollector.Storage;
 public sealed class FlowRecordStore
 {
     private DataTable dataTable;
+    /// <summary>Guards dataTable; the table itself is replaced by Flush, so it cannot be the lock.</summary>
+    private readonly object syncRoot = new object();
     private string connectionString;
     private Timer resetTimer;
     private System.Timers.Timer insertTimer;
@@ -194,7 +196,7 @@ public sealed class FlowRecordStore
         {
             try
             {
-                lock (dataTable)
+                lock (syncRoot)
                 {
                     DataRow row = dataTable.NewRow();
                     uint exporterIp = AddressHelpers.AddressToUInt(record.FlowExporter.Address);
@@ -266,9 +268,8 @@ public sealed class FlowRecordStore
             }
             catch (Exception ex)
             {
-                // Rebuilding the schema replaces the buffer, so every row buffered so far is
-                // discarded.
-                CreateSchema();
+                // Only this record is lost: its row was never added, and the rows buffered so far
+                // stay.
                 Logger.Exception(ex);
                 return;
             }
@@ -302,10 +303,12 @@ public sealed class FlowRecordStore
                     using (SqlConnection connection = new SqlConnection(connectionString))
                     {
                         connection.Open();
-                        SqlBulkCopy sbc = new SqlBulkCopy(connection);
-                        sbc.DestinationTableName = "FlowCollector.StatNonHandled";
-                        sbc.WriteToServer(tableData);
-                        sbc.Close();
+                        using (SqlBulkCopy sbc = new SqlBulkCopy(connection))
+                        {
+                            sbc.DestinationTableName = "FlowCollector.StatNonHandled";
+                            sbc.WriteToServer(tableData);
+                            sbc.Close();
+                        }
                         Logger.Debug<int>("Inserted elements: {0}", tableData.Rows.Count);
                     }
                 }
@@ -405,7 +408,7 @@ public sealed class FlowRecordStore
             DataTable copy;
             // The swap happens under the lock so AddRecord never adds to a table being written.
             // The write then runs on its own thread so callers are not blocked by the database.
-            lock (dataTable)
+            lock (syncRoot)
             {
                 copy = dataTable;
                 CreateSchema();

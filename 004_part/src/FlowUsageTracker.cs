@@ -35,8 +35,7 @@ public sealed class FlowUsageTracker
 
 	/// <summary>
 	/// Loads each cache in turn and stops at the first one that reports a non-zero result. The
-	/// timers are wired and started only when every load succeeds. Any failure is swallowed, so the
-	/// caller cannot tell whether the timers ever started.
+	/// timers are wired and started only when every load succeeds; a failure is logged.
 	/// </summary>
 	public void InitializeStorage()
 	{
@@ -91,8 +90,9 @@ public sealed class FlowUsageTracker
 			};
 			this.sweepTimer.Start();
 		}
-		catch (Exception)
+		catch (Exception ex)
 		{
+			Logger.Exception(ex);
 		}
 		finally
 		{
@@ -220,11 +220,14 @@ public sealed class FlowUsageTracker
 					});
 					// The first sighting of a key seeds its counter with the stored monthly total.
 					// Later flows add to that counter on top of the seed.
+					// Under the locks that the sweep and the flush take as they walk these lists.
+					lock (this.trafficCounters)
 					if (!this.trafficCounters.ContainsKey(key))
 					{
 						UlongPair counter = new UlongPair();
 						counter.SetLow(this.monthlyBuilder.GetOrLoadByteCount(windowId, usageId, monthStart, monthEnd));
 						this.trafficCounters.Add(key, counter);
+						lock (this.pendingCharges)
 						if (!this.pendingCharges.ContainsKey(key))
 						{
 							this.pendingCharges.Add(key, new decimal(0));
@@ -320,9 +323,8 @@ public sealed class FlowUsageTracker
 			{
 				if (entry.ProtocolNumber() == priority)
 				{
-					// SortedList.Add throws on a duplicate key, so two matching entries with the
-					// same start time raise an exception here.
-					byStart.Add(entry.StartTime(), entry.SourcePort());
+					// Of two matching entries with the same start time, the later one counts.
+					byStart[entry.StartTime()] = entry.SourcePort();
 				}
 			}
 		}
@@ -376,17 +378,18 @@ public sealed class FlowUsageTracker
 
 	/// <summary>
 	/// Writes one row per key through the stored procedure. Counter values are sent as DBNull, so
-	/// each row carries only the charge amount.
+	/// each row carries only the charge amount. The charges not written go back to pendingCharges.
 	/// </summary>
 	public void SaveCharges(object pData)
 	{
 		SortedList<string, decimal> charges = (SortedList<string, decimal>)pData;
 		SqlConnection sqlConnection = new SqlConnection(this.GetConnectionString());
+		int i = 0;
 		try
 		{
 			sqlConnection.Open();
 			SqlCommand sqlCommand = StoredProcedureFactory.CreateCommand(sqlConnection, StringCache.GetString(888325364), true);
-			for (int i = 0; i < charges.Count; i++)
+			for (i = 0; i < charges.Count; i++)
 			{
 				string[] parts = charges.Keys[i].Split(new char[] { '|' });
 				sqlCommand.Parameters[StringCache.GetString(888340363)].Value = int.Parse(parts[0]);
@@ -405,6 +408,15 @@ public sealed class FlowUsageTracker
 		catch (Exception ex)
 		{
 			Logger.Exception(StringCache.GetString(888325209), ex);
+			lock (this.pendingCharges)
+			{
+				for (; i < charges.Count; i++)
+				{
+					decimal pending;
+					this.pendingCharges.TryGetValue(charges.Keys[i], out pending);
+					this.pendingCharges[charges.Keys[i]] = pending + charges.Values[i];
+				}
+			}
 		}
 		finally
 		{
@@ -451,7 +463,7 @@ public sealed class FlowUsageTracker
 								// replaces the low part and the high part is cleared.
 								if ((int)sqlCommand.Parameters[0].Value != 0)
 								{
-									ulong total = (ulong)sqlCommand.Parameters[StringCache.GetString(888325298)].Value;
+									ulong total = Convert.ToUInt64(sqlCommand.Parameters[StringCache.GetString(888325298)].Value);
 									this.trafficCounters[key].SetLow(total);
 									this.trafficCounters[key].SetHigh(0UL);
 								}
@@ -481,9 +493,11 @@ public sealed class FlowUsageTracker
 					{
 						for (int j = 0; j < this.trafficCounters.Count; j++)
 						{
-							if (this.trafficCounters.Keys[j].StartsWith(keyValuePair.Key + StringCache.GetString(888340326) + keyValuePair.Value))
+							// The separator after the usage id keeps 1|2 from matching 1|23; the index
+							// steps back after a removal, so the next entry is not skipped.
+							if (this.trafficCounters.Keys[j].StartsWith(keyValuePair.Key + StringCache.GetString(888340326) + keyValuePair.Value + StringCache.GetString(888340326)))
 							{
-								this.trafficCounters.RemoveAt(j);
+								this.trafficCounters.RemoveAt(j--);
 							}
 							this.usageAggregator.RemoveEntry(keyValuePair.Key, keyValuePair.Value);
 						}
@@ -502,13 +516,23 @@ public sealed class FlowUsageTracker
 	}
 
 	/// <summary>
-	/// Saves the live pendingCharges list directly, not a snapshot, and without taking its lock.
+	/// Saves a snapshot of the pending charges, taken and reset under their lock as the flush timer
+	/// does, so the timer does not save them again.
 	/// </summary>
 	public void FlushAll()
 	{
 		try
 		{
-			this.SaveCharges(this.pendingCharges);
+			SortedList<string, decimal> charges;
+			lock (this.pendingCharges)
+			{
+				charges = new SortedList<string, decimal>(this.pendingCharges);
+				foreach (string key in charges.Keys)
+				{
+					this.pendingCharges[key] = new decimal(0);
+				}
+			}
+			this.SaveCharges(charges);
 			this.FlushBuckets(null);
 		}
 		catch (Exception ex)

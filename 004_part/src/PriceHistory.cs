@@ -79,7 +79,8 @@ public sealed class PriceHistory
                     {
                         if (x.FlowCount() == meterId && x.PeakRate() == currentLevel)
                         {
-                            rates.Add(x.Timestamp(), x.AverageRate());
+                            // Of two factors with the same timestamp, the later one counts.
+                            rates[x.Timestamp()] = x.AverageRate();
                         }
                     }
                 }
@@ -93,7 +94,7 @@ public sealed class PriceHistory
         }
         catch (Exception ex)
         {
-            string msg = ex.Message;
+            Logger.Exception(ex);
         }
         return ret;
     }

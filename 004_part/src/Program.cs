@@ -20,7 +20,8 @@ static class Program
             Logger.Configure( Path.Combine( Environment.GetFolderPath( Environment.SpecialFolder.CommonApplicationData ), AppInfo.ServiceFolderName() ), runAs, LogLevels.Info | LogLevels.Warning | LogLevels.Error | LogLevels.Exception );
             if ( runAs == AppInfo.GetText5() || runAs == AppInfo.ServiceTypeFile() )
             {
-                runAs = args[1];
+                // A switch without a name runs the default one.
+                runAs = args.Length > 1 ? args[1] : AppInfo.GetText6();
                 FlowCollectorService startupParams = new FlowCollectorService( runAs );
                 startupParams.RunConsole();
 
@@ -40,6 +41,11 @@ static class Program
                 ServicesToRun = new ServiceBase[] { new FlowCollectorService( runAs ) };
                 ServiceBase.Run( ServicesToRun );
             }
+        }
+        else
+        {
+            // The service control manager may start the program without arguments: the default name.
+            ServiceBase.Run( new FlowCollectorService( runAs ) );
         }
     }
 

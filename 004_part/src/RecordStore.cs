@@ -56,9 +56,8 @@ public sealed class RecordStore
                             directionName = sqlReader.GetString(6);
                             chargedDevice = sqlReader.GetBoolean(7);
 
-                            // Add throws on a repeated direction id. Two rows with the same
-                            // direction id therefore end the load with a return value of 1.
-                            directionNames.Add(d_id, directionName);
+                            // A direction id may come once per address; its name is kept once.
+                            directionNames[d_id] = directionName;
 
                             record = new FlowRecord2(d_id, ip, sqlReader.GetInt32(2),
                                 sqlReader.GetDateTime(3), sqlReader.GetInt32(4),
@@ -104,9 +103,8 @@ public sealed class RecordStore
             {
                 if (record.ProtocolNumber() == directionID)
                 {
-                    // Two matching records with the same start time make Add throw, and this
-                    // method does not catch it.
-                    sourceList.Add(record.StartTime(), record.SourcePort());
+                    // Of two matching records with the same start time, the later one counts.
+                    sourceList[record.StartTime()] = record.SourcePort();
                 }
             }
 

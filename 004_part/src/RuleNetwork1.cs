@@ -63,11 +63,9 @@ public sealed class RuleNetwork1 : IComparable
 
   public int CompareTo(object obj)
   {
-    // Throws InvalidCastException for any other type and NullReferenceException for null. It never
-    // returns 0, even for equal starts.
+    // Throws InvalidCastException for any other type and NullReferenceException for null. Equal
+    // starts compare as 0.
     RuleNetwork1 ruleNetwork = (RuleNetwork1) obj;
-    if (this.fromIp >= (long) ruleNetwork.GetFromIp())
-      return 1;
-    return -1;
+    return this.fromIp.CompareTo(ruleNetwork.GetFromIp());
   }
 }

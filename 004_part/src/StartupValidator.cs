@@ -91,28 +91,32 @@ public sealed class StartupValidator
     public ValidityWindow FindBlock(uint ip, int dir, System.DateTime packetTimestamp)
     {
         List<ValidityWindow> list = null;
-        if (!this.blocks.TryGetValue(ip, out list))
+        // Under the lock that Reload takes, so a reload never clears the blocks under this search.
+        lock (this.blocks)
         {
-            return null;
-        }
-        try
-        {
-            foreach (ValidityWindow cache in list)
+            if (!this.blocks.TryGetValue(ip, out list))
             {
-                if (cache.Category == dir)
+                return null;
+            }
+            try
+            {
+                foreach (ValidityWindow cache in list)
                 {
-                    if (cache.IsWithin(packetTimestamp))
+                    if (cache.Category == dir)
                     {
-                        return new ValidityWindow(cache.Id, cache.Category, cache.Priority, cache.GetVersion(), cache.StartDate, cache.EndDate, cache.Size);
+                        if (cache.IsWithin(packetTimestamp))
+                        {
+                            return new ValidityWindow(cache.Id, cache.Category, cache.Priority, cache.GetVersion(), cache.StartDate, cache.EndDate, cache.Size);
+                        }
+                        continue;
                     }
-                    continue;
                 }
             }
-        }
-        catch (Exception exception)
-        {
-            this.lastError = exception;
-            return null;
+            catch (Exception exception)
+            {
+                this.lastError = exception;
+                return null;
+            }
         }
         return null;
     }

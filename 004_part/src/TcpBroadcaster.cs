@@ -66,7 +66,10 @@ public sealed class TcpBroadcaster
 				this.acceptThread.Abort();
 			}
 		}
-		this.clients.Clear();
+		lock (this.syncRoot)
+		{
+			this.clients.Clear();
+		}
 		this.listener.Stop();
 	}
 
@@ -82,7 +85,10 @@ public sealed class TcpBroadcaster
 					tcpClient = this.listener.AcceptTcpClient();
 					// A 1-second send timeout limits how long a slow client can block Broadcast.
 					tcpClient.SendTimeout = 1000;
-					this.clients.Add(tcpClient);
+					lock (this.syncRoot)
+					{
+						this.clients.Add(tcpClient);
+					}
 				}
 				catch (ThreadAbortException)
 				{
@@ -105,6 +111,7 @@ public sealed class TcpBroadcaster
 	{
 		// Non-ASCII characters are replaced during encoding.
 		byte[] bytes = Encoding.ASCII.GetBytes(text + StringCache.GetString(888333508));
+		lock (this.syncRoot)
 		for (int i = 0; i < this.clients.Count; i++)
 		{
 			try

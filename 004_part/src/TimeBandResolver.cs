@@ -69,13 +69,12 @@ public sealed class TimeBandResolver
         }
         // For example, a date of 5 March in any year also checks 5 March 3000. Year 3000 is not a
         // leap year, so 29 February becomes 28 February.
-        dayDate = dayDate.AddYears(0xbb8 - dayDate.Year);
-        if (list.TryGetValue(dayDate, out num))
+        if (list.TryGetValue(dayDate.AddYears(0xbb8 - dayDate.Year), out num))
         {
             return num;
         }
-        // The weekday comes from the date after the year shift. Saturday gives 2, Sunday gives 3,
-        // and any other day gives 1.
+        // The weekday comes from the date itself. Saturday gives 2, Sunday gives 3, and any other
+        // day gives 1.
         if (dayDate.DayOfWeek == DayOfWeek.Saturday)
         {
             return 2;

@@ -77,19 +77,22 @@ public sealed class UdpCollector : UDPServer
 
     protected override void PacketReceived(UDPPacketBuffer buffer)
     {
-        // With no handler registered the packet is dropped and nothing is logged.
-        if (this.receivedHandler != null)
+        // With no handler registered the packet is dropped and nothing is logged. The chain is read
+        // once, so a handler removed meanwhile cannot leave a null to call.
+        PacketHandler handler = this.receivedHandler;
+        if (handler != null)
         {
             Logger.Debug<string>("UDPListener: UDP packet received. Datagram length = {0}, remote endpoint = {1}", buffer.DataLength.ToString(), buffer.RemoteEndPoint.ToString());
-            this.receivedHandler(buffer);
+            handler(buffer);
         }
     }
 
     protected override void PacketSent(UDPPacketBuffer buffer, int numBytes)
     {
-        if (this.sentHandler != null)
+        PacketSentHandler handler = this.sentHandler;
+        if (handler != null)
         {
-            this.sentHandler(buffer, numBytes);
+            handler(buffer, numBytes);
         }
     }
 

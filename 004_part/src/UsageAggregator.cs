@@ -106,54 +106,58 @@ public sealed class UsageAggregator
         int retVal = -1;
         List<OrderRecord> cgl = null;
 
-        if ( assignedCollectors.TryGetValue( colId, out cgl ) )
-            foreach ( OrderRecord col in cgl )
-                if ( col.GetProductId() == colGroupId )
-                    if ( col.GetQuantity() == expId )
-                    {
-                        retVal = col.GetOrderId();
-                        break;
-                    }
-
-        // if no matching assigned collector was loaded, insert it in the database and add it to the list
-        if ( retVal == -1 )
+        // under the lock that LoadEntries and RemoveEntry take, so the list never changes under this search
+        lock ( assignedCollectors )
         {
-            try
-            {
-                SqlCommand cmd = new SqlCommand( "pCollectorGroupsInsCollAssignmentFast", connection );
-                cmd.CommandType = CommandType.StoredProcedure;
-                cmd.Parameters.Add( new SqlParameter( "@iCollectorId", SqlDbType.Int ) );
-                cmd.Parameters["@iCollectorId"].Value = colId;
-                cmd.Parameters.Add( new SqlParameter( "@iCollectorGroupId", SqlDbType.Int ) );
-                cmd.Parameters["@iCollectorGroupId"].Value = colGroupId;
-                cmd.Parameters.Add( new SqlParameter( "@iExporterId", SqlDbType.Int ) );
-                if ( expId == 0 )
-                    cmd.Parameters["@iExporterId"].Value = DBNull.Value;
-                else
-                    cmd.Parameters["@iExporterId"].Value = expId;
-                cmd.Parameters.Add( new SqlParameter( "@iServiceResult", SqlDbType.Int ) );
-                cmd.Parameters["@iServiceResult"].Direction = ParameterDirection.ReturnValue;
+            if ( assignedCollectors.TryGetValue( colId, out cgl ) )
+                foreach ( OrderRecord col in cgl )
+                    if ( col.GetProductId() == colGroupId )
+                        if ( col.GetQuantity() == expId )
+                        {
+                            retVal = col.GetOrderId();
+                            break;
+                        }
 
-                if ( connection.State != ConnectionState.Open )
-                    connection.Open();
-                cmd.ExecuteNonQuery();
-                retVal = Convert.ToInt32( cmd.Parameters["@iServiceResult"].Value );
-
-                if ( assignedCollectors.TryGetValue( colId, out cgl ) )
-                {
-                    cgl.Add( new OrderRecord( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
-                }
-                else
-                {
-                    cgl = new List<OrderRecord>();
-                    cgl.Add( new OrderRecord( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
-                    // else create a new one
-                    assignedCollectors.Add( colId, cgl );
-                }
-            }
-            catch ( Exception ex )
+            // if no matching assigned collector was loaded, insert it in the database and add it to the list
+            if ( retVal == -1 )
             {
-                Logger.Exception( "Assigned collector could not be inserted for: ", ex );
+                try
+                {
+                    SqlCommand cmd = new SqlCommand( "pCollectorGroupsInsCollAssignmentFast", connection );
+                    cmd.CommandType = CommandType.StoredProcedure;
+                    cmd.Parameters.Add( new SqlParameter( "@iCollectorId", SqlDbType.Int ) );
+                    cmd.Parameters["@iCollectorId"].Value = colId;
+                    cmd.Parameters.Add( new SqlParameter( "@iCollectorGroupId", SqlDbType.Int ) );
+                    cmd.Parameters["@iCollectorGroupId"].Value = colGroupId;
+                    cmd.Parameters.Add( new SqlParameter( "@iExporterId", SqlDbType.Int ) );
+                    if ( expId == 0 )
+                        cmd.Parameters["@iExporterId"].Value = DBNull.Value;
+                    else
+                        cmd.Parameters["@iExporterId"].Value = expId;
+                    cmd.Parameters.Add( new SqlParameter( "@iServiceResult", SqlDbType.Int ) );
+                    cmd.Parameters["@iServiceResult"].Direction = ParameterDirection.ReturnValue;
+
+                    if ( connection.State != ConnectionState.Open )
+                        connection.Open();
+                    cmd.ExecuteNonQuery();
+                    retVal = Convert.ToInt32( cmd.Parameters["@iServiceResult"].Value );
+
+                    if ( assignedCollectors.TryGetValue( colId, out cgl ) )
+                    {
+                        cgl.Add( new OrderRecord( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
+                    }
+                    else
+                    {
+                        cgl = new List<OrderRecord>();
+                        cgl.Add( new OrderRecord( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
+                        // else create a new one
+                        assignedCollectors.Add( colId, cgl );
+                    }
+                }
+                catch ( Exception ex )
+                {
+                    Logger.Exception( "Assigned collector could not be inserted for: ", ex );
+                }
             }
         }
 
@@ -173,9 +177,11 @@ public sealed class UsageAggregator
                     while ( index < colList.Count )
                     {
                         cg = colList[index];
+                        // after a removal the next entry moves to this index
                         if ( cg.GetOrderId() == orderId )
                             colList.RemoveAt( index );
-                        index++;
+                        else
+                            index++;
                     }
             }
             catch

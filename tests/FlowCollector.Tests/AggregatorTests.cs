@@ -29,9 +29,10 @@ namespace FlowCollector.Tests
             string root = AppDomain.CurrentDomain.BaseDirectory;
             while (!File.Exists(Path.Combine(root, "FlowCollector.sln")))
                 root = Path.GetDirectoryName(root.TrimEnd(Path.DirectorySeparatorChar));
-            // Exporters and their templates, two nested address ranges (the wide one first), a charging window for 10.0.0.1 port 1234.
-            File.WriteAllText(DataFile, "<FlowCollector>"
-                + Device(1, "127.0.0.1") + Device(2, "10.0.2.1") + Device(3, "10.0.3.1") + Device(5, "10.0.5.1")
+            // Exporters and their templates (a device without an address list first: the ones after it still load), two nested
+            // address ranges (the wide one first), a charging window for 10.0.0.1 port 1234.
+            File.WriteAllText(DataFile, "<FlowCollector><dbo.Device><TemplateID>9</TemplateID></dbo.Device>"
+                + Device(1, "127.0.0.1") + Device(2, "10.0.2.1") + Device(3, "10.0.3.1") + Device(5, "10.0.5.1") + Device(7, "10.0.7.1")
                 + Range("10.4.0.0", "10.4.255.255", 1) + Range("10.4.1.0", "10.4.1.255", 2)
                 + "<dbo.HashMap><FilterName>default</FilterName><Category>1234</Category><Priority>1</Priority><StartDate>2000-01-01T00:00:00</StartDate>"
                 + "<EndDate>2100-01-01T00:00:00</EndDate><IPAddress>10.0.0.1</IPAddress><Version>7</Version><PeriodStart>2000-01-01T00:00:00</PeriodStart>"
@@ -169,6 +170,9 @@ namespace FlowCollector.Tests
             {
                 service.Stop();
             }
+            // The charging caches stop at a hidden procedure name; that failure is logged.
+            using (FileStream log = new FileStream(Collector.LogPath(name), FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                Assert.Contains("InitializeStorage", new StreamReader(log).ReadToEnd());
             Assert.Equal(new[] { Flow("10.0.0.1", 0, "10.0.0.2", 0, 6, 4500) }, Flows(1));
             DateTime slot = (DateTime)sql.Rows("dbo.Flows", "TemplateID = 1")[0]["RecordDate"];
             Assert.Equal(slot.Date.AddHours(slot.Hour), slot);
@@ -273,6 +277,47 @@ namespace FlowCollector.Tests
             };
             Assert.True(Collector.WaitFor(() => Flows(2).SequenceEqual(keptRows.OrderBy(s => s))));
             Assert.True(Collector.WaitFor(() => Flows(3).SequenceEqual(new[] { Flow("10.2.0.1", 0, "10.2.0.2", 0, 0, 180), Flow("10.2.0.2", 0, "10.2.0.1", 0, 0, 30) }.OrderBy(s => s))));
+        }
+
+        [Fact]
+        public void Stop_WritesWhatTheProcessorStillMerged_AndTheAggregatorStartsAgain()
+        {
+            FlowsStorage storage = new FlowsStorage();
+            FlowAggregator aggregator = new FlowAggregator(storage, new ManualResetEvent(false));
+            aggregator.SetConfig(Config(Options()));
+            FieldInfo buffer = typeof(FlowAggregator).GetField("buffer", BindingFlags.NonPublic | BindingFlags.Instance);
+            for (int run = 1; run <= 2; run++)
+            {
+                aggregator.CanCollect();
+                storage.AddRecord(Record("10.0.7.1", "10.7.0.1", "10.7.0." + (2 * run), 1, 2, 6, 10));
+                Assert.True(Collector.WaitFor(() => ((IDictionary)buffer.GetValue(aggregator)).Count == 1));
+                // Stopped at once: the processor, asleep, takes this record after the stop began.
+                storage.AddRecord(Record("10.0.7.1", "10.7.0.1", "10.7.0." + (2 * run + 1), 1, 2, 6, 10));
+                aggregator.CanStart();
+                Assert.True(Collector.WaitFor(() => Flows(7).Length == 2 * run));
+            }
+        }
+
+        [Fact]
+        public void Charging_DayTypeOfItsOwnWeekday_LaterFactorOfOneTime_ChargesKeptWhenTheDatabaseIsDown()
+        {
+            // 4 May 2024 has no calendar entry and is a Saturday (4 May 3000 is a Sunday).
+            TimeBandResolver calendar = new TimeBandResolver();
+            calendar.table.Add(1, new SortedList<DateTime, byte>());
+            Assert.Equal(2, calendar.GetDayType(new DateTime(2024, 5, 4), 1));
+
+            PriceHistory prices = new PriceHistory();
+            prices.AddPrice(new UsageSnapshot(new DateTime(2024, 1, 1), 2, 1.2m, 1));
+            prices.AddPrice(new UsageSnapshot(new DateTime(2024, 1, 1), 2, 1.5m, 1));
+            Assert.Equal(new[] { 15m, 15m }, new[] { prices.ApplyRate(new DateTime(2024, 5, 4), 2, 10m), prices.ApplyRate(new DateTime(2024, 5, 4), 2, 10m) });
+
+            // The flush timer takes the charges; a save that fails puts them back for the next one.
+            FlowUsageTracker tracker = new FlowUsageTracker();
+            tracker.SetConnectionString("Data Source=tcp:127.0.0.1,1;Connect Timeout=1");
+            var pending = (SortedList<string, decimal>)typeof(FlowUsageTracker).GetField("pendingCharges", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(tracker);
+            pending.Add("1|2|2024-05-01|2024-05-31|0|-", 5m);
+            typeof(FlowUsageTracker).GetMethod("CollectPendingCharges", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(tracker, new object[] { null, null });
+            Assert.True(Collector.WaitFor(() => { lock (pending) return pending.Values[0] == 5m; }));
         }
 
         [Fact]

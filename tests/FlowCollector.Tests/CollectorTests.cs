@@ -159,17 +159,18 @@ namespace FlowCollector.Tests
             {
                 collector.Start();
                 // Past the size limit the log is closed (so complete on disk) and opened anew:
-                // the file name's timestamp is a hidden string, so the new file is the same file.
+                // the file name's timestamp is a hidden string, so the new file is the same file,
+                // which keeps what it holds.
                 Collector.Send(first, port);
-                Assert.True(Collector.WaitFor(() => Same(FirstPayload(name, first.Length), first)));
+                Assert.True(Collector.WaitFor(() => Holds(name, first)));
                 Collector.Send(second, port);
-                Assert.True(Collector.WaitFor(() => Same(FirstPayload(name, second.Length), second)));
+                Assert.True(Collector.WaitFor(() => Holds(name, first, second)));
 
                 config.MaxBinFileSize = long.MaxValue;
                 System.DateTime due = System.DateTime.Now.AddMinutes(-1);
                 deadline.SetValue(collector, due);
                 Collector.Send(third, port);
-                Assert.True(Collector.WaitFor(() => Same(FirstPayload(name, third.Length), third)));
+                Assert.True(Collector.WaitFor(() => Holds(name, first, second, third)));
                 Assert.Equal(due.AddHours(1), (System.DateTime)deadline.GetValue(collector));
             }
             finally
@@ -179,20 +180,14 @@ namespace FlowCollector.Tests
             Collector.Clean(name);
         }
 
-        /// <summary>The first frame's payload, cut to length, once the file holds that much.</summary>
-        private static byte[] FirstPayload(string name, int length)
+        /// <summary>Whether the bin log's frames carry these packets, in this order, and no more.</summary>
+        private static bool Holds(string name, params byte[][] packets)
         {
             using (FileStream stream = new FileStream(Collector.BinFile(name), FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
             {
-                BinaryReader reader = new BinaryReader(stream);
-                if (stream.Length < 12 + length)
-                    return null;
-                reader.ReadBytes(reader.ReadInt32());
-                reader.ReadInt32();
-                return reader.ReadBytes(length);
+                var frames = Collector.ReadFrames(stream);
+                return frames.Count == packets.Length && frames.Zip(packets, (f, p) => f.Item2.SequenceEqual(p)).All(same => same);
             }
         }
-
-        private static bool Same(byte[] a, byte[] b) => a != null && a.SequenceEqual(b);
     }
 }

@@ -14,6 +14,8 @@ namespace FlowCollector.Tests
     public class ServiceTests : IDisposable
     {
         private const string Name = "fctest_service";
+        /// <summary>The name that the program takes when it is started without arguments.</summary>
+        private const string DefaultName = "fc2";
         private readonly string home = Path.Combine(Path.GetTempPath(), "fctest_sc_" + Guid.NewGuid().ToString("N"));
 
         public ServiceTests()
@@ -29,6 +31,8 @@ namespace FlowCollector.Tests
         {
             Sc("delete", Name);
             Collector.Clean(Name);
+            Sc("delete", DefaultName);
+            Collector.Clean(DefaultName);
             if (Directory.Exists(home))
                 Directory.Delete(home, true);
         }
@@ -61,6 +65,22 @@ namespace FlowCollector.Tests
             // OnStop let every thread end, so the service's process ends; Mono's own shutdown after that may take a while.
             string proc = "/proc/" + Regex.Match(started, @"PID\s+:\s+(\d+)").Groups[1].Value;
             Assert.True(Collector.WaitFor(() => !Directory.Exists(proc), 60));
+        }
+
+        [Fact]
+        public void WithoutArguments_TheServiceRunsUnderTheDefaultName()
+        {
+            int port = Collector.FreePort();
+            Collector.WriteConfig(DefaultName, port, FlowCollectorConfig.CompressionModeEnum.none);
+            Assert.Contains("SUCCESS", Sc("create", DefaultName, "binPath=", "\"" + typeof(FlowCollectorService).Assembly.Location + "\""));
+            Assert.Contains("4  RUNNING", Sc("start", DefaultName));
+            // It reads the default name's config: it listens on that port and adds the unknown exporter there.
+            Assert.True(Collector.WaitFor(() =>
+            {
+                Collector.Send(Collector.V5(80), port, "127.0.0.2");
+                return Collector.ReadConfig(DefaultName).FlowSources.Any(s => s.Address == "127.0.0.2");
+            }, 30));
+            Assert.Contains("1  STOPPED", Sc("stop", DefaultName));
         }
 
         private string Sc(params string[] words)
