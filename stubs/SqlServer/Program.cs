@@ -27,7 +27,7 @@ namespace SqlServerStandIn
                 return 2;
             }
             string schema = args.Length > 2 ? args[2]
-                : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "004_part", "sql", "FlowCollector.sql");
+                : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "FlowCollector", "sql", "FlowCollector.sql");
             db = new Database(Path.GetFullPath(schema), Path.GetFullPath(args[1]));
             var listener = new TcpListener(IPAddress.Loopback, int.Parse(args[0]));
             listener.Start();

@@ -46,7 +46,7 @@ Public Class ServiceControlTests
         ' Install, start and configure links; this page is no profile's, so configure stays enabled.
         Assert.Equal({True, False, True}, Links(page))
         Assert.False(ServiceInstallerAPI.ServiceSendSignal(Name, 129))
-        Dim commandLine As String = Chr(34) & Path.Combine(Root, "004_part", "src", "bin", "Debug", "FlowCollector.exe") & Chr(34) & " " & Name
+        Dim commandLine As String = Chr(34) & Path.Combine(Root, "FlowCollector", "bin", "Debug", "FlowCollector.exe") & Chr(34) & " " & Name
         Assert.True(ServiceInstallerAPI.InstallService(commandLine, Name, Nothing, Nothing, Nothing, Nothing))
         Assert.False(ServiceInstallerAPI.InstallService(commandLine, Name, Nothing, Nothing, Nothing, Nothing))
         Assert.Equal(System.ServiceProcess.ServiceControllerStatus.Stopped, ServiceInstallerAPI.ServiceStatus(Name))
