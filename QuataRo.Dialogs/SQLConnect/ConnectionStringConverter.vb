@@ -48,44 +48,44 @@ Namespace SQLConnect
 
             ' TryGetValue sets a missing key's variable to Nothing, which concatenates as
             ' empty text.
-            Dim i As String = String.Empty
-            Dim s As String = String.Empty
-            Dim u As String = String.Empty
-            Dim p As String = String.Empty
-            Dim e As String = String.Empty
-            Dim t As String = String.Empty
-            Dim w As String = Nothing
-            pairs.TryGetValue("Data Source", s)
-            pairs.TryGetValue("User ID", u)
-            pairs.TryGetValue("Password", p)
-            pairs.TryGetValue("Encrypt", e)
-            pairs.TryGetValue("Initial Catalog", i)
-            pairs.TryGetValue("TrustServerCertificate", t)
+            Dim initialCatalog As String = String.Empty
+            Dim dataSource As String = String.Empty
+            Dim userId As String = String.Empty
+            Dim password As String = String.Empty
+            Dim encrypt As String = String.Empty
+            Dim trustServerCertificate As String = String.Empty
+            Dim integratedSecurity As String = Nothing
+            pairs.TryGetValue("Data Source", dataSource)
+            pairs.TryGetValue("User ID", userId)
+            pairs.TryGetValue("Password", password)
+            pairs.TryGetValue("Encrypt", encrypt)
+            pairs.TryGetValue("Initial Catalog", initialCatalog)
+            pairs.TryGetValue("TrustServerCertificate", trustServerCertificate)
             ' SSPI is Windows authentication, True in SqlClient's words; True or False stays as it is.
-            If pairs.TryGetValue("Integrated Security", w) AndAlso String.Compare(w, "SSPI", True) = 0 Then w = "True"
+            If pairs.TryGetValue("Integrated Security", integratedSecurity) AndAlso String.Compare(integratedSecurity, "SSPI", True) = 0 Then integratedSecurity = "True"
 
-            If String.IsNullOrEmpty(i) Then
+            If String.IsNullOrEmpty(initialCatalog) Then
                 'handle a missing Initial Catalog
-                connstr = "Data Source=" & s & ";User Id=" & u & ";Password=" & p & ";"
+                connstr = "Data Source=" & dataSource & ";User Id=" & userId & ";Password=" & password & ";"
 
                 ' A missing value gives True only when Data Source is empty.
-                If w Is Nothing Then
-                    If String.IsNullOrEmpty(s) Then
+                If integratedSecurity Is Nothing Then
+                    If String.IsNullOrEmpty(dataSource) Then
                         connstr &= "Integrated Security=True;"
                     Else
                         connstr &= "Integrated Security=False;"
                     End If
                 Else
-                    connstr &= "Integrated Security=" & w & ";"
+                    connstr &= "Integrated Security=" & integratedSecurity & ";"
                 End If
 
-                connstr &= "Encrypt=" & e & ";TrustServerCertificate=" & t & ";"
+                connstr &= "Encrypt=" & encrypt & ";TrustServerCertificate=" & trustServerCertificate & ";"
             Else
                 ' For example, "Data Source=srv;Initial Catalog=db" gives "Data Source=srv;User
                 ' Id=;Password=;Encrypt=;Initial Catalog=db;TrustServerCertificate=;".
-                connstr = "Data Source=" & s & ";User Id=" & u & ";Password=" & p & ";Encrypt=" & e & ";Initial Catalog=" & i & ";TrustServerCertificate=" & t & ";"
+                connstr = "Data Source=" & dataSource & ";User Id=" & userId & ";Password=" & password & ";Encrypt=" & encrypt & ";Initial Catalog=" & initialCatalog & ";TrustServerCertificate=" & trustServerCertificate & ";"
                 ' Windows authentication stays, or SqlClient would log in with the empty user.
-                If w IsNot Nothing Then connstr &= "Integrated Security=" & w & ";"
+                If integratedSecurity IsNot Nothing Then connstr &= "Integrated Security=" & integratedSecurity & ";"
             End If
             Return connstr
         End Function
