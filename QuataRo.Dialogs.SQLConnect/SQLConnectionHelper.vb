@@ -55,8 +55,7 @@ Friend Class SQLConnectionHelper
         If Not LocalOnly Then
             Try
                 Dim servers As DataTable
-                Dim instance As System.Data.Sql.SqlDataSourceEnumerator = System.Data.Sql.SqlDataSourceEnumerator.Instance
-                servers = instance.GetDataSources()
+                servers = System.Data.Sql.SqlDataSourceEnumerator.Instance.GetDataSources()
 
                 For Each Row As DataRow In servers.Rows
                     Dim tmp As String = CStr(Row("ServerName"))
