@@ -15,13 +15,13 @@ Public NotInheritable Class VDialogSound
     ''' <summary>
     ''' Event key name under the .Default scheme, for example SystemAsterisk.
     ''' </summary>
-    Private ReadOnly _child As String
+    Private ReadOnly _eventKey As String
 
     ''' <summary>
     ''' Friend: outside this assembly, instances come only from the shared properties.
     ''' </summary>
-    Friend Sub New(ByVal child As String)
-        Me._child = child
+    Friend Sub New(ByVal eventKey As String)
+        Me._eventKey = eventKey
     End Sub
 
     ''' <summary>
@@ -34,7 +34,7 @@ Public NotInheritable Class VDialogSound
             Dim path As String
             ' GetValue gives Nothing for a missing key, and TryCast gives Nothing for a non-string
             ' value.
-            path = TryCast(Registry.GetValue("HKEY_CURRENT_USER\AppEvents\Schemes\Apps\.Default\" & _child & "\.current", Nothing, Nothing), String)
+            path = TryCast(Registry.GetValue("HKEY_CURRENT_USER\AppEvents\Schemes\Apps\.Default\" & _eventKey & "\.current", Nothing, Nothing), String)
 
             ' Relative values are retried under %WINDIR%. A Nothing path makes Path.Combine throw
             ' ArgumentNullException, caught below as ArgumentException.
