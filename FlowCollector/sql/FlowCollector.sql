@@ -1,4 +1,4 @@
--- FlowCollector database: the tables and the stored procedures that the collector (004) calls by name.
+-- FlowCollector database: the tables and the stored procedures that the collector calls by name.
 -- Run once against a SQL Server instance (sqlcmd -i FlowCollector.sql); stubs/SqlServer reads the same file.
 IF DB_ID(N'FlowCollector') IS NULL CREATE DATABASE FlowCollector;
 GO
