@@ -58,14 +58,14 @@ Friend Class SQLConnectionHelper
                 servers = System.Data.Sql.SqlDataSourceEnumerator.Instance.GetDataSources()
 
                 For Each Row As DataRow In servers.Rows
-                    Dim tmp As String = CStr(Row("ServerName"))
+                    Dim serverName As String = CStr(Row("ServerName"))
                     ' InstanceName is empty for a default instance. A named one becomes
                     ' "SERVER\INSTANCE", e.g. "HOST" plus "SQLEXPRESS" gives "HOST\SQLEXPRESS".
                     If Row("InstanceName").ToString.Length > 0 Then
-                        tmp = tmp + "\" + Row("InstanceName").ToString
+                        serverName = serverName + "\" + Row("InstanceName").ToString
                     End If
 
-                    list.Add(tmp)
+                    list.Add(serverName)
                 Next
 
                 ' The network path returns here and never reaches the SMO lookup. On failure it
