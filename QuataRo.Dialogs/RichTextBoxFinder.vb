@@ -53,7 +53,7 @@ Public Class RichTextBoxFinder : Implements System.IDisposable
         Dim options As RichTextBoxFinds = Nothing
         Dim StartingPoint As Integer = Nothing
         Dim locateResult As Integer = Nothing
-        With [_Find]
+        With _Find
             If .chkMatchCase.Checked = True Then options = options Or RichTextBoxFinds.MatchCase
             If .chkWholeWord.Checked = True Then options = options Or RichTextBoxFinds.WholeWord
             If .optUp.Checked = True Then options = options Or RichTextBoxFinds.Reverse
