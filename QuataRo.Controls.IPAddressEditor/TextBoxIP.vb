@@ -169,9 +169,7 @@ Public Class TextBoxIP
         Dim part3 As UInt32 = (ip - part1 * 256 * 256 * 256 - part2 * 256 * 256) \ 256
         Dim part4 As UInt32 = (ip - part1 * 256 * 256 * 256 - part2 * 256 * 256 - part3 * 256)
 
-        Dim result As String = part1 & "." & part2 & "." & part3 & "." & part4
-
-        Return result
+        Return part1 & "." & part2 & "." & part3 & "." & part4
     End Function
 
     Protected Overrides Sub OnLeave(ByVal e As System.EventArgs)
