@@ -43,7 +43,7 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			if (this.startupValidator.Reload(sqlConnection) > 0)
+			if (this.validityWindowStore.Reload(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338476));
 			}
@@ -174,7 +174,7 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			validity = this.startupValidator.FindBlock(srcIp, srcPort, flowCaptureTime);
+			validity = this.validityWindowStore.FindBlock(srcIp, srcPort, flowCaptureTime);
 			if (validity != null)
 			{
 				windowId = validity.Id;
@@ -553,9 +553,9 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			if (this.startupValidator.Reload(sqlConnection) > 0)
+			if (this.validityWindowStore.Reload(sqlConnection) > 0)
 			{
-				Exception ex = this.startupValidator.lastError;
+				Exception ex = this.validityWindowStore.lastError;
 				if (ex != null)
 				{
 					throw new Exception(string.Format(StringCache.GetString(888325407), ex.Message, ex.TargetSite.Module.Name, ex.TargetSite.Name));
@@ -611,7 +611,7 @@ public sealed class FlowUsageTracker
 
 	private List<FlowSource2> flowSources = new List<FlowSource2>();
 
-	private StartupValidator startupValidator = new StartupValidator();
+	private ValidityWindowStore validityWindowStore = new ValidityWindowStore();
 
 	private RecordStore recordStore = new RecordStore();
 

@@ -7,7 +7,7 @@ using System.Data.SqlClient;
 /// Holds validity windows keyed by the exact IPv4 address from column 5, loaded for the current
 /// filter name.
 /// </summary>
-public sealed class StartupValidator
+public sealed class ValidityWindowStore
 {
     public Exception lastError;
     private SortedList<uint, List<ValidityWindow>> blocks = new SortedList<uint, List<ValidityWindow>>();
@@ -27,7 +27,7 @@ public sealed class StartupValidator
     {
         List<ValidityWindow> list = null;
         uint key = 0;
-        int num2 = 0;
+        int windowId = 0;
         long iD = 0L;
         lock (this.blocks)
         {
@@ -48,7 +48,7 @@ public sealed class StartupValidator
                     key = AddressHelpers.StringToIPV4(row[5].ToString());
                     // A DBNull in a cast column throws. The method then returns 1 and sets
                     // lastError, with blocks only partly filled.
-                    num2 = (int) row[0];
+                    windowId = (int) row[0];
                     System.DateTime time = (System.DateTime) row[7];
                     System.DateTime time2 = (System.DateTime) row[8];
                     // The kept window is the overlap of columns 3–4 and columns 7–8. For example,
@@ -65,12 +65,12 @@ public sealed class StartupValidator
                         // seen. From then on it is 1 for every later row, including first rows of
                         // new addresses.
                         iD = 1L;
-                        list.Add(new ValidityWindow(num2, (int) row[1], (int) row[2], (int) row[6], time3, time4, iD));
+                        list.Add(new ValidityWindow(windowId, (int) row[1], (int) row[2], (int) row[6], time3, time4, iD));
                         list = null;
                         continue;
                     }
                     list = new List<ValidityWindow>();
-                    list.Add(new ValidityWindow(num2, (int) row[1], (int) row[2], (int) row[6], time3, time4, iD));
+                    list.Add(new ValidityWindow(windowId, (int) row[1], (int) row[2], (int) row[6], time3, time4, iD));
                     this.blocks.Add(key, list);
                     list = null;
                 }
