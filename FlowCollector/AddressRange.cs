@@ -5,32 +5,32 @@ using System;
 /// negative.
 /// </summary>
 [Serializable]
-public sealed class RuleNetwork1 : IComparable
+public sealed class AddressRange : IComparable
 {
   private long fromIp;
   private long toIp;
   private string description;
 
-  public RuleNetwork1(long fromIp, long toIp)
+  public AddressRange(long fromIp, long toIp)
   {
     this.fromIp = fromIp;
     this.toIp = toIp;
   }
 
-  public RuleNetwork1(string strFromIp, string strToIp)
+  public AddressRange(string strFromIp, string strToIp)
   {
     this.fromIp = IpNetworkProcessor.IP2Int(strFromIp);
     this.toIp = IpNetworkProcessor.IP2Int(strToIp);
   }
 
-  public RuleNetwork1(string iPNetwork)
+  public AddressRange(string iPNetwork)
   {
     uint from;
     uint to;
     // A malformed network string leaves the bounds as whatever the parser writes to them.
     IpNetworkProcessor.CIRDNetworkToIpRange(iPNetwork, out from, out to);
-    this.fromIp = (long) from;
-    this.toIp = (long) to;
+    this.fromIp = from;
+    this.toIp = to;
   }
 
   public long GetFromIp() => this.fromIp;
@@ -58,14 +58,14 @@ public sealed class RuleNetwork1 : IComparable
   public override string ToString()
   {
     string format = StringCache.GetString(888337845);
-    return string.Format(format, (object) IpNetworkProcessor.Long2IP(this.fromIp), (object) IpNetworkProcessor.Long2IP(this.toIp));
+    return string.Format(format, IpNetworkProcessor.Long2IP(this.fromIp), IpNetworkProcessor.Long2IP(this.toIp));
   }
 
   public int CompareTo(object obj)
   {
     // Throws InvalidCastException for any other type and NullReferenceException for null. Equal
     // starts compare as 0.
-    RuleNetwork1 ruleNetwork = (RuleNetwork1) obj;
-    return this.fromIp.CompareTo(ruleNetwork.GetFromIp());
+    AddressRange other = (AddressRange) obj;
+    return this.fromIp.CompareTo(other.GetFromIp());
   }
 }
