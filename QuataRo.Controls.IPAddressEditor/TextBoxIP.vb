@@ -106,8 +106,8 @@ Public Class TextBoxIP
                         ' Builds the text as it would be after this keystroke replaces the
                         ' selection, then allows "/" plus at most two digits, up to 32. A digit
                         ' before the slash, or over the whole text, leaves no number after it.
-                        Dim tempstr As String = Me.Text.Substring(0, Me.SelectionStart) & e.KeyChar.ToString & Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
-                        If Not IsNumeric(tempstr.Substring(1)) OrElse CInt(tempstr.Substring(1)) > 32 OrElse tempstr.Length > 3 Then
+                        Dim newText As String = Me.Text.Substring(0, Me.SelectionStart) & e.KeyChar.ToString & Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
+                        If Not IsNumeric(newText.Substring(1)) OrElse CInt(newText.Substring(1)) > 32 OrElse newText.Length > 3 Then
                             e.Handled = True
                         End If
                     Else
@@ -126,16 +126,16 @@ Public Class TextBoxIP
                             e.Handled = True
                         End If
                     ElseIf Char.IsDigit(e.KeyChar) Then
-                        Dim tempText As String = Me.Text.Substring(0, Me.SelectionStart) & e.KeyChar.ToString & Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
-                        Dim strs = tempText.Split("."c)
+                        Dim newText As String = Me.Text.Substring(0, Me.SelectionStart) & e.KeyChar.ToString & Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
+                        Dim octets = newText.Split("."c)
                         ' The number of dots before the caret gives the index of the octet being
                         ' edited.
-                        Dim i As Integer = GetCharsCount(tempText, "."c, 0, Me.SelectionStart)
-                        If CInt(strs(i)) > 255 OrElse strs(i).Length > 3 Then
+                        Dim octetIndex As Integer = GetCharsCount(newText, "."c, 0, Me.SelectionStart)
+                        If CInt(octets(octetIndex)) > 255 OrElse octets(octetIndex).Length > 3 Then
                             ' When the caret is at the end and fewer than three dots exist, a dot
                             ' is appended first so the digit starts the next octet: "25" then "6"
                             ' gives "25.6".
-                            If GetCharsCount(tempText, "."c, 0, 65000) < 3 And Me.SelectionStart = Me.TextLength Then
+                            If GetCharsCount(newText, "."c, 0, 65000) < 3 And Me.SelectionStart = Me.TextLength Then
                                 Me.AppendText(".")
                             Else
                                 e.Handled = True
@@ -192,22 +192,22 @@ Public Class TextBoxIP
         ' Needs all four octets, unlike keystroke and paste checks, which accept partial text.
         Return IsTextValid(Nothing, True)
     End Function
-    Private Function ArrayContains(ByVal Array As Array, ByVal str As String) As Boolean
-        For i As Integer = Array.GetLowerBound(0) To Array.GetUpperBound(0)
+    Private Function ArrayContains(ByVal values As Array, ByVal str As String) As Boolean
+        For i As Integer = values.GetLowerBound(0) To values.GetUpperBound(0)
             ' Exact string match, so padded forms such as "00" are rejected.
-            If Array(i) = str Then Return True
+            If values(i) = str Then Return True
         Next
         Return False
     End Function
     Private Function IsTextValid(Optional ByVal Text As String = Nothing, Optional ByVal NeedCompleted As Boolean = False) As Boolean
         If Text Is Nothing Then Text = Me.Text
-        Dim strs() As String = Text.Split("."c)
+        Dim octets() As String = Text.Split("."c)
 
         Select Case Me.Style
             Case enumContentStyle.ipv4
-                If strs.Length > 4 Then Return False
-                If NeedCompleted And strs.Length <> 4 Then Return False
-                For Each str In strs
+                If octets.Length > 4 Then Return False
+                If NeedCompleted And octets.Length <> 4 Then Return False
+                For Each str In octets
                     ' An empty octet fails IsNumeric, so a trailing dot makes the text invalid.
                     If Not IsNumeric(str) OrElse str.Length > 3 OrElse CInt(str) > 255 OrElse CInt(str) < 0 Then Return False
                 Next
@@ -218,18 +218,18 @@ Public Class TextBoxIP
                 Else
 
                     ' Octet values whose bits are contiguous leading ones.
-                    Dim s() As String = New String() {"255", "254", "252", "248", "240", "224", "192", "128", "0"}
+                    Dim maskOctets() As String = New String() {"255", "254", "252", "248", "240", "224", "192", "128", "0"}
 
 
-                    If strs.Length > 4 Then Return False
-                    If NeedCompleted And strs.Length <> 4 Then Return False
+                    If octets.Length > 4 Then Return False
+                    If NeedCompleted And octets.Length <> 4 Then Return False
                     ' A 255 is accepted only before the first octet that is not 255, and after that
                     ' octet only 0.
                     Dim check255 As Boolean = True
 
-                    For Each str In strs
+                    For Each str In octets
                         If Not IsNumeric(str) OrElse str.Length > 3 _
-                        OrElse Not ArrayContains(s, str) Then
+                        OrElse Not ArrayContains(maskOctets, str) Then
                             Return False
                         Else
                             If str = "255" Then
@@ -250,10 +250,10 @@ Public Class TextBoxIP
 
         Select Case m.Msg
             Case WM_PASTE
-                Dim t As String = System.Windows.Forms.Clipboard.GetText()
+                Dim pastedText As String = System.Windows.Forms.Clipboard.GetText()
                 ' The paste is checked as the text it would produce; if that is invalid the
                 ' message is not passed on and nothing is inserted.
-                Dim NewText As String = Me.Text.Substring(0, Me.SelectionStart) & t & Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
+                Dim NewText As String = Me.Text.Substring(0, Me.SelectionStart) & pastedText & Me.Text.Substring(Me.SelectionStart + Me.SelectionLength)
 
                 If IsTextValid(NewText, False) Then
                     MyBase.WndProc(m)
