@@ -59,7 +59,7 @@ public sealed class FlowUsageTracker
 			{
 				throw new Exception(StringCache.GetString(888338758));
 			}
-			if (this.recordCounter.LoadInterfaceMaps(sqlConnection) > 0)
+			if (this.interfaceMaps.LoadInterfaceMaps(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338694));
 			}
@@ -179,8 +179,8 @@ public sealed class FlowUsageTracker
 			{
 				windowId = validity.Id;
 				priority = validity.Priority;
-				contractId = this.recordCounter.GetInterfaceIndex(dstPort);
-				portGroup = this.recordCounter.GetSecondaryIndex(dstPort);
+				contractId = this.interfaceMaps.GetInputIndex(dstPort);
+				portGroup = this.interfaceMaps.GetOutputIndex(dstPort);
 				usageId = 0;
 				key = string.Empty;
 				try
@@ -621,7 +621,7 @@ public sealed class FlowUsageTracker
 
 	private MonthlyBuilder monthlyBuilder = new MonthlyBuilder();
 
-	private RecordCounter recordCounter = new RecordCounter();
+	private InterfaceMaps interfaceMaps = new InterfaceMaps();
 
 	private FlowLoader flowLoader = new FlowLoader();
 

@@ -52,13 +52,13 @@ public struct ByteSequence
     }
 }
 
-public sealed class RecordCounter
+public sealed class InterfaceMaps
 {
 
     private SortedList<int, int> cacheIN = new SortedList<int, int>();
     private SortedList<int, int> cacheOUT = new SortedList<int, int>();
 
-    public RecordCounter()
+    public InterfaceMaps()
     {
     }
 
@@ -87,7 +87,7 @@ public sealed class RecordCounter
         return 0;
     }
 
-    public int GetInterfaceIndex(int id)
+    public int GetInputIndex(int id)
     {
         int result = -1;
         // Unknown ids return -1.
@@ -96,7 +96,7 @@ public sealed class RecordCounter
         return result;
     }
 
-    public int GetSecondaryIndex(int id)
+    public int GetOutputIndex(int id)
     {
         int result = 0;
         cacheOUT.TryGetValue(id, out result);
