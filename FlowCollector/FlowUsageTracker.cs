@@ -51,7 +51,7 @@ public sealed class FlowUsageTracker
 			{
 				throw new Exception(StringCache.GetString(888338906));
 			}
-			if (this.deviceChecker.Reload(sqlConnection) > 0)
+			if (this.agentList.Reload(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338829));
 			}
@@ -169,7 +169,7 @@ public sealed class FlowUsageTracker
 		int usageId = 0;
 		string key = string.Empty;
 		string description = null;
-		int deviceId = 0;
+		int agentId = 0;
 		SqlConnection sqlConnection = new SqlConnection(this.GetConnectionString());
 		try
 		{
@@ -186,12 +186,12 @@ public sealed class FlowUsageTracker
 				try
 				{
 					description = this.recordStore.GetDescription(this.recordStore.GetLatestValue(contractId, priority));
-					deviceId = this.deviceChecker.FindOrInsert(description, sqlConnection);
+					agentId = this.agentList.FindOrInsert(description, sqlConnection);
 					bool passed = this.recordStore.HasPassed(contractId, this.recordStore.GetLatestValue(contractId, priority));
 					// The version is passed only when the latest contract value has passed.
 					// Otherwise 0 stands for "no version", and the same convention appears in the
 					// key.
-					usageId = this.usageAggregator.FindOrCreateEntry(windowId, deviceId, passed ? validity.GetVersion() : 0, sqlConnection);
+					usageId = this.usageAggregator.FindOrCreateEntry(windowId, agentId, passed ? validity.GetVersion() : 0, sqlConnection);
 					if (usageId == 0)
 					{
 						return;
@@ -568,7 +568,7 @@ public sealed class FlowUsageTracker
 				{
 					throw new Exception(StringCache.GetString(888325886));
 				}
-				if (this.deviceChecker.Reload(sqlConnection) > 0)
+				if (this.agentList.Reload(sqlConnection) > 0)
 				{
 					throw new Exception(StringCache.GetString(888325796));
 				}
@@ -615,7 +615,7 @@ public sealed class FlowUsageTracker
 
 	private RecordStore recordStore = new RecordStore();
 
-	private DeviceChecker deviceChecker = new DeviceChecker();
+	private AgentList agentList = new AgentList();
 
 	private UsageAggregator usageAggregator = new UsageAggregator();
 

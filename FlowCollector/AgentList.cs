@@ -6,7 +6,7 @@ using System.Data.SqlClient;
 /// <summary>
 /// Keeps an in-memory copy of the agent rows returned by the stored procedure.
 /// </summary>
-public sealed class DeviceChecker
+public sealed class AgentList
 {
     private List<ItemInfo> items = new List<ItemInfo>();
 
@@ -41,7 +41,7 @@ public sealed class DeviceChecker
 
     public int FindOrInsert(string name, System.Data.SqlClient.SqlConnection cn)
     {
-        int num = -1;
+        int agentId = -1;
         // Under the lock that Reload takes, so a reload never clears the list under this search.
         lock (this.items)
         {
@@ -49,11 +49,11 @@ public sealed class DeviceChecker
             {
                 if ((cache.GetTitle() == name) && (cache.GetSize() == -3))
                 {
-                    num = cache.GetNumber();
+                    agentId = cache.GetNumber();
                     break;
                 }
             }
-            if (num == -1)
+            if (agentId == -1)
             {
                 try
                 {
@@ -66,10 +66,10 @@ public sealed class DeviceChecker
                     command.Parameters.Add(new SqlParameter("@ID", SqlDbType.Int));
                     command.Parameters["@ID"].Direction = ParameterDirection.ReturnValue;
                     command.ExecuteNonQuery();
-                    num = Convert.ToInt32(command.Parameters["@ID"].Value);
+                    agentId = Convert.ToInt32(command.Parameters["@ID"].Value);
                     // Caching the new row means the next call with the same name finds it instead of
                     // inserting it again.
-                    this.items.Add(new ItemInfo(num, name, 1, -3, false, 0));
+                    this.items.Add(new ItemInfo(agentId, name, 1, -3, false, 0));
                 }
                 catch (Exception exception)
                 {
@@ -77,6 +77,6 @@ public sealed class DeviceChecker
                 }
             }
         }
-        return num;
+        return agentId;
     }
 }
