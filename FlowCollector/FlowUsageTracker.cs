@@ -55,7 +55,7 @@ public sealed class FlowUsageTracker
 			{
 				throw new Exception(StringCache.GetString(888338829));
 			}
-			if (this.usageAggregator.LoadEntries(sqlConnection) > 0)
+			if (this.assignmentList.LoadEntries(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338758));
 			}
@@ -191,7 +191,7 @@ public sealed class FlowUsageTracker
 					// The version is passed only when the latest contract value has passed.
 					// Otherwise 0 stands for "no version", and the same convention appears in the
 					// key.
-					usageId = this.usageAggregator.FindOrCreateEntry(windowId, agentId, passed ? validity.GetVersion() : 0, sqlConnection);
+					usageId = this.assignmentList.FindOrCreateEntry(windowId, agentId, passed ? validity.GetVersion() : 0, sqlConnection);
 					if (usageId == 0)
 					{
 						return;
@@ -499,7 +499,7 @@ public sealed class FlowUsageTracker
 							{
 								this.trafficCounters.RemoveAt(j--);
 							}
-							this.usageAggregator.RemoveEntry(keyValuePair.Key, keyValuePair.Value);
+							this.assignmentList.RemoveEntry(keyValuePair.Key, keyValuePair.Value);
 						}
 					}
 				}
@@ -572,7 +572,7 @@ public sealed class FlowUsageTracker
 				{
 					throw new Exception(StringCache.GetString(888325796));
 				}
-				if (this.usageAggregator.LoadEntries(sqlConnection) > 0)
+				if (this.assignmentList.LoadEntries(sqlConnection) > 0)
 				{
 					throw new Exception(StringCache.GetString(888325712));
 				}
@@ -617,7 +617,7 @@ public sealed class FlowUsageTracker
 
 	private AgentList agentList = new AgentList();
 
-	private UsageAggregator usageAggregator = new UsageAggregator();
+	private AssignmentList assignmentList = new AssignmentList();
 
 	private MonthlyBuilder monthlyBuilder = new MonthlyBuilder();
 
