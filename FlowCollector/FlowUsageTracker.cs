@@ -312,7 +312,7 @@ public sealed class FlowUsageTracker
 		int activeContract = -1;
 		int priceVersion = 0;
 		List<FlowRecord2> entries = null;
-		List<FlowCounters> rules = null;
+		List<RateRule> rules = null;
 		SortedList<DateTime, int> byStart = new SortedList<DateTime, int>();
 		int hour = flowCaptureTime.Hour;
 		short timeBand = this.timeBandResolver.GetDayType(flowCaptureTime, portGroup);
@@ -348,13 +348,13 @@ public sealed class FlowUsageTracker
 			rules = this.rateRuleStore.GetGroup(activeContract);
 			if (rules != null)
 			{
-				foreach (FlowCounters rule in rules)
+				foreach (RateRule rule in rules)
 				{
 					// The hour window includes both ends. For example, a rule spanning 8 to 17
 					// matches captures from 08:00 up to 17:59.
-					if (rule.RecordId() == activeContract && rule.Protocol() == timeBand && rule.TcpFlags() <= hour && hour <= rule.TypeOfService())
+					if (rule.ProfileId() == activeContract && rule.DayType() == timeBand && rule.FromHour() <= hour && hour <= rule.ToHour())
 					{
-						rate = rule.TotalBytes();
+						rate = rule.Rate();
 						break;
 					}
 				}

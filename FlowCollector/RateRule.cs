@@ -1,50 +1,50 @@
 using System;
 
 /// <summary>
-/// Immutable per-record counters. Protocol, TCP flags and type of service are single bytes (0–255);
-/// total bytes is decimal so it is not limited by int range.
+/// Immutable rate rule of a profile: its rate on a day type from one hour to another. Day type and
+/// hours are single bytes (0–255); the rate is decimal so it is not limited by int range.
 /// </summary>
-public sealed class FlowCounters
+public sealed class RateRule
 {
 
-    private int m_recordId;
-    private byte m_protocol;
-    private byte m_tcpFlags;
-    private byte m_typeOfService;
-    private decimal m_totalBytes;
+    private int m_profileId;
+    private byte m_dayType;
+    private byte m_fromHour;
+    private byte m_toHour;
+    private decimal m_rate;
 
-    public FlowCounters(int RecordId, byte Protocol, byte TcpFlags, byte TypeOfService, decimal TotalBytes)
+    public RateRule(int ProfileId, byte DayType, byte FromHour, byte ToHour, decimal Rate)
     {
-        m_recordId = RecordId;
-        m_protocol = Protocol;
-        m_tcpFlags = TcpFlags;
-        m_typeOfService = TypeOfService;
-        m_totalBytes = TotalBytes;
+        m_profileId = ProfileId;
+        m_dayType = DayType;
+        m_fromHour = FromHour;
+        m_toHour = ToHour;
+        m_rate = Rate;
     }
 
-    public int RecordId()
+    public int ProfileId()
     {
-        return this.m_recordId;
+        return this.m_profileId;
     }
 
-    public byte Protocol()
+    public byte DayType()
     {
-        return this.m_protocol;
+        return this.m_dayType;
     }
 
-    public byte TcpFlags()
+    public byte FromHour()
     {
-        return this.m_tcpFlags;
+        return this.m_fromHour;
     }
 
-    public byte TypeOfService()
+    public byte ToHour()
     {
-        return this.m_typeOfService;
+        return this.m_toHour;
     }
 
-    public decimal TotalBytes()
+    public decimal Rate()
     {
-        return this.m_totalBytes;
+        return this.m_rate;
     }
 }
 
