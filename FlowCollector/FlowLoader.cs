@@ -8,12 +8,12 @@ using System.Data.SqlClient;
 public sealed class FlowLoader
 {
     /// <summary>Nothing to load: 0, success.</summary>
-    public int gu(SqlConnection connection)
+    public int Load(SqlConnection connection)
     {
         return 0;
     }
 
-    public List<Statistic> gv(int contractID, ulong trafficInMB, ulong numBytes)
+    public List<Statistic> GetShares(int contractID, ulong trafficInMB, ulong numBytes)
     {
         return new List<Statistic> { new Statistic(contractID, numBytes, 1f) };
     }

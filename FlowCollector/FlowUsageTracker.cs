@@ -63,7 +63,7 @@ public sealed class FlowUsageTracker
 			{
 				throw new Exception(StringCache.GetString(888338694));
 			}
-			if (this.flowLoader.gu(sqlConnection) > 0)
+			if (this.flowLoader.Load(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338743));
 			}
@@ -257,7 +257,7 @@ public sealed class FlowUsageTracker
 				List<Statistic> shares = null;
 				if (numActivePTContract != -1)
 				{
-					shares = this.LoadFlows(numActivePTContract, trafficInMB, bytesTransfered);
+					shares = this.GetShares(numActivePTContract, trafficInMB, bytesTransfered);
 				}
 				if (rate == -1m)
 				{
@@ -371,9 +371,9 @@ public sealed class FlowUsageTracker
 		return rate;
 	}
 
-	public List<Statistic> LoadFlows(int contractID, ulong trafficInMB, ulong numBytes)
+	public List<Statistic> GetShares(int contractID, ulong trafficInMB, ulong numBytes)
 	{
-		return this.flowLoader.gv(contractID, trafficInMB, numBytes);
+		return this.flowLoader.GetShares(contractID, trafficInMB, numBytes);
 	}
 
 	/// <summary>
