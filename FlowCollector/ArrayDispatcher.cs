@@ -3,7 +3,6 @@ internal static class ArrayDispatcher {
     /// Forwards the startup arguments unchanged, as the same array rather than a copy.
     /// </summary>
     private static void Dispatch(string[] args) {
-        string[] arguments = args;
-        Program.Main(arguments);
+        Program.Main(args);
     }
 }

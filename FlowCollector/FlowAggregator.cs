@@ -203,8 +203,7 @@ public sealed class FlowAggregator : CollectorBase
 			// ApplicationName is written back into the config, so every later connection in this
 			// class carries it.
 			sqlConnectionStringBuilder.ApplicationName = AppInfo.qc();
-			SqlConnectionStringBuilder sqlConnectionStringBuilder2 = sqlConnectionStringBuilder;
-			GetConfig().ConnectionString = sqlConnectionStringBuilder2.ConnectionString;
+			GetConfig().ConnectionString = sqlConnectionStringBuilder.ConnectionString;
 			// A failed check is only logged; startup still goes on.
 			CheckConnection();
 			PrepareDatabase();
@@ -379,8 +378,7 @@ public sealed class FlowAggregator : CollectorBase
 				Logger.Info(string.Format("Flow flush ended, {0}", dictionary.Count));
 			});
 			thread.Name = "Flushing to database " + pending.Count;
-			Thread thread2 = thread;
-			thread2.Start(pending);
+			thread.Start(pending);
 		}
 		catch (Exception e)
 		{
@@ -509,8 +507,7 @@ public sealed class FlowAggregator : CollectorBase
 		{
 			return new Ipv4Address(a, 0, 0, true);
 		}
-		Ipv4Address result = LookupSubnet(a, b);
-		return result;
+		return LookupSubnet(a, b);
 	}
 
 	/// <summary>

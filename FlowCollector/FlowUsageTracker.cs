@@ -96,7 +96,7 @@ public sealed class FlowUsageTracker
 		}
 		finally
 		{
-			((IDisposable)sqlConnection).Dispose();
+			sqlConnection.Dispose();
 		}
 	}
 
@@ -151,7 +151,7 @@ public sealed class FlowUsageTracker
 		}
 		finally
 		{
-			((IDisposable)sqlConnection).Dispose();
+			sqlConnection.Dispose();
 		}
 	}
 
@@ -296,7 +296,7 @@ public sealed class FlowUsageTracker
 		}
 		finally
 		{
-			((IDisposable)sqlConnection).Dispose();
+			sqlConnection.Dispose();
 		}
 	}
 
@@ -420,7 +420,7 @@ public sealed class FlowUsageTracker
 		}
 		finally
 		{
-			((IDisposable)sqlConnection).Dispose();
+			sqlConnection.Dispose();
 		}
 	}
 
@@ -505,7 +505,7 @@ public sealed class FlowUsageTracker
 				}
 				finally
 				{
-					((IDisposable)sqlConnection).Dispose();
+					sqlConnection.Dispose();
 				}
 			}
 			catch (Exception ex)
@@ -588,7 +588,7 @@ public sealed class FlowUsageTracker
 		}
 		finally
 		{
-			((IDisposable)sqlConnection).Dispose();
+			sqlConnection.Dispose();
 		}
 		Debug.WriteLine(StringCache.GetString(888325656) + DateTime.Now.ToString(StringCache.GetString(888325392)));
 	}

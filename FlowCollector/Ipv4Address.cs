@@ -19,7 +19,6 @@ public struct Ipv4Address
     public override string ToString()
     {
         // The text is the address prefixed with "*".
-        string x = "*";
-        return x + AddressHelpers.IPv4ToString(Address);
+        return "*" + AddressHelpers.IPv4ToString(Address);
     }
 }
