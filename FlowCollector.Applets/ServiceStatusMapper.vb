@@ -17,37 +17,37 @@ Friend NotInheritable Class ServiceStatusMapper
 
          Case ServiceProcess.ServiceControllerStatus.Stopped
 
-            value = PropertyTranslate.SCSTATUS_Stopped
+            value = Strings2.SCSTATUS_Stopped
 
          Case ServiceProcess.ServiceControllerStatus.StopPending
 
-            value = PropertyTranslate.SCSTATUS_StopPending
+            value = Strings2.SCSTATUS_StopPending
 
          Case ServiceProcess.ServiceControllerStatus.Running
 
-            value = PropertyTranslate.SCSTATUS_Running
+            value = Strings2.SCSTATUS_Running
 
          Case ServiceProcess.ServiceControllerStatus.StartPending
 
-            value = PropertyTranslate.SCSTATUS_StartPending
+            value = Strings2.SCSTATUS_StartPending
 
          Case ServiceProcess.ServiceControllerStatus.Paused
 
-            value = PropertyTranslate.SCSTATUS_Paused
+            value = Strings2.SCSTATUS_Paused
 
          Case ServiceProcess.ServiceControllerStatus.PausePending
 
-            value = PropertyTranslate.SCSTATUS_PausePending
+            value = Strings2.SCSTATUS_PausePending
 
          Case ServiceProcess.ServiceControllerStatus.ContinuePending
 
-            value = PropertyTranslate.SCSTATUS_ContinuePending
+            value = Strings2.SCSTATUS_ContinuePending
 
          ' Catches any value outside the seven named states, such as an integer cast to the enum,
          ' so callers always get a display text instead of an empty string.
          Case Else
 
-            value = PropertyTranslate.SCSTATUS_Other
+            value = Strings2.SCSTATUS_Other
 
       End Select
 

@@ -58,7 +58,7 @@ Public Class ServicesController
     Private Sub vvInstallClick(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles InstallLink.LinkClicked
         If ServiceInstallerAPI.IsServiceInstalled(vvLongDescription) Then
 
-            If MsgBox(Strings1.oe(), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
+            If MsgBox(Strings2.oe(), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Dim ret As Boolean = ServiceInstallerAPI.UnInstallService(vvLongDescription)
 
             End If
@@ -97,21 +97,21 @@ Public Class ServicesController
         Select Case vServiceStatus
 
             Case ServiceControllerStatus.Stopped
-                vServiceState = Strings1.oc()
+                vServiceState = Strings2.oc()
             Case ServiceControllerStatus.StopPending
-                vServiceState = Strings1.od()
+                vServiceState = Strings2.od()
             Case ServiceControllerStatus.Running
-                vServiceState = Strings1.oa()
+                vServiceState = Strings2.oa()
             Case ServiceControllerStatus.StartPending
-                vServiceState = Strings1.ob()
+                vServiceState = Strings2.ob()
             Case ServiceControllerStatus.Paused
-                vServiceState = Strings1.ny()
+                vServiceState = Strings2.ny()
             Case ServiceControllerStatus.PausePending
-                vServiceState = Strings1.nz()
+                vServiceState = Strings2.nz()
             Case ServiceControllerStatus.ContinuePending
-                vServiceState = Strings1.nw()
+                vServiceState = Strings2.nw()
             Case Else
-                vServiceState = Strings1.nx()
+                vServiceState = Strings2.nx()
 
                 'Check if this setup requires credentials
                 SystemAccountCheck.Enabled = True
@@ -147,15 +147,15 @@ Public Class ServicesController
 
         End If
         If vServiceStatus = ServiceControllerStatus.Running Then
-            StartLink.Text = Strings1.nu
+            StartLink.Text = Strings2.nu
         Else
-            StartLink.Text = Strings1.nt
+            StartLink.Text = Strings2.nt
 
         End If
 
         If vServiceStatus = -1 Then
-            InstallLink.Text = Strings1.ns
-        Else : InstallLink.Text = Strings1.nv
+            InstallLink.Text = Strings2.ns
+        Else : InstallLink.Text = Strings2.nv
         End If
         ' Install or uninstall is refused while the service runs or is changing state.
         InstallLink.Enabled = enableExecutionControl And Not (vServiceStatus = ServiceControllerStatus.Running)
