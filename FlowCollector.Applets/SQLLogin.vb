@@ -111,7 +111,7 @@ Public Class SQLLogin
     End Property
 
     Function ToADO() As String
-        Return ConnectionStringconverter.NetToAdo(ConnectionString, Driver)
+        Return ConnectionStringConverter.NetToAdo(ConnectionString, Driver)
     End Function
 
     Sub FromAdo(ByVal ADOCnString As String)
@@ -200,27 +200,27 @@ Public Class SQLLogin
 
         ' Dialog changed a little. Add the extra bits to contain what we need
 
-        Dim cmbXTRA As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Size = mVbDialog.cmbDatabaseName.Size}
-        With cmbXTRA.Items
+        Dim DriverCombo As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Size = mVbDialog.cmbDatabaseName.Size}
+        With DriverCombo.Items
             .AddRange(New String() {".NET (SQLClient) Driver", ".NET (ODBC) Driver", "OLE DB (ADO) Driver"})
         End With
         ' Driver must be -1, 0, 1 or 2. Any other value makes the SelectedIndex setter throw. The
         ' item order fixes the meaning of Driver, which ToADO also uses.
-        cmbXTRA.SelectedIndex = Driver
+        DriverCombo.SelectedIndex = Driver
 
-        Dim lblXtra As Panel = Nothing
+        Dim DriverPanel As Panel = Nothing
         Dim label As Label = Nothing
         If DriverVisible Then
             label = New Label With {.Text = String.Empty, .Visible = True, .AutoSize = True}
-            lblXtra = New Panel With {.Visible = True, .Size = New Size(mVbDialog.Width, cmbXTRA.Height + 3)}
-            lblXtra.Controls.Add(label)
-            lblXtra.Controls.Add(cmbXTRA)
-            mVbDialog.LayoutTable.Controls.Add(lblXtra)
-            cmbXTRA.Location = mVbDialog.cmbDatabaseName.Location
+            DriverPanel = New Panel With {.Visible = True, .Size = New Size(mVbDialog.Width, DriverCombo.Height + 3)}
+            DriverPanel.Controls.Add(label)
+            DriverPanel.Controls.Add(DriverCombo)
+            mVbDialog.LayoutTable.Controls.Add(DriverPanel)
+            DriverCombo.Location = mVbDialog.cmbDatabaseName.Location
             label.Location = New Point(4, 6)
             ' The dialog grows by the new row plus the table's top and bottom margins, so the
             ' existing rows keep their size.
-            mVbDialog.Height += lblXtra.Height + mVbDialog.LayoutTable.Margin.Top + mVbDialog.LayoutTable.Margin.Bottom
+            mVbDialog.Height += DriverPanel.Height + mVbDialog.LayoutTable.Margin.Top + mVbDialog.LayoutTable.Margin.Bottom
         End If
 
         Dim AutoConnectCheck As New CheckBox With {.Text = String.Empty, .Visible = True, .Checked = AutoConnect, .AutoSize = True}
@@ -251,7 +251,7 @@ Public Class SQLLogin
         ' The hidden combo and check box are read back anyway. When they are not shown, Driver and
         ' AutoConnect keep the values they had before the call.
         AutoConnect = AutoConnectCheck.Checked
-        Driver = cmbXTRA.SelectedIndex
+        Driver = DriverCombo.SelectedIndex
         ' The full string is captured before the password is cleared. Clearing it first would lose
         ' the password from ConnectionString too.
         ConnectionString = mVbDialog.ConnectionInfo.ConnectionString
@@ -260,7 +260,7 @@ Public Class SQLLogin
         mSavePassword = mVbDialog.RememberPassword
 
         ' The extra rows go again, so that the next call adds them to the dialog as Create made it.
-        For Each extra As Panel In New Panel() {lblXtra, AutoConnectPanel}
+        For Each extra As Panel In New Panel() {DriverPanel, AutoConnectPanel}
             If extra IsNot Nothing Then
                 mVbDialog.LayoutTable.Controls.Remove(extra)
                 mVbDialog.Height -= extra.Height + mVbDialog.LayoutTable.Margin.Top + mVbDialog.LayoutTable.Margin.Bottom
