@@ -1,10 +1,10 @@
 ''' <summary>
 ''' The one instance that switches the user interface language of this process.
 ''' </summary>
-Friend NotInheritable Class MyServices2
-    Private Shared ReadOnly m_Instance As New MyServices2
+Friend NotInheritable Class MyServices
+    Private Shared ReadOnly m_Instance As New MyServices
 
-    Public Shared Function GetXInstance() As MyServices2
+    Public Shared Function GetInstance() As MyServices
         Return m_Instance
     End Function
 
