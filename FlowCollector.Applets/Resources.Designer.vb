@@ -6,7 +6,7 @@ Option Explicit On
 '''</summary>
 <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
  Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "4.0.0.0")>  _
-Friend NotInheritable Class Resources2
+Friend NotInheritable Class Resources
     
     Private Shared resourceMan As Global.System.Resources.ResourceManager
     
@@ -17,7 +17,7 @@ Friend NotInheritable Class Resources2
     '''</summary>
     Friend Shared Function GetResourceManager() As Global.System.Resources.ResourceManager
         If Object.ReferenceEquals(resourceMan, Nothing) Then
-            Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("CollectorAdmApplets.Resources", GetType(Resources2).Assembly)
+            Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("CollectorAdmApplets.Resources", GetType(Resources).Assembly)
             resourceMan = temp
         End If
         Return resourceMan
