@@ -32,7 +32,7 @@ Partial Class frmExporterEdit
         Me.DataItem = New System.Windows.Forms.BindingSource(Me.components)
         Me.txtDescription = New System.Windows.Forms.TextBox()
         Me.Label3 = New System.Windows.Forms.Label()
-        Me.txtCode = New System.Windows.Forms.TextBox()
+        Me.txtAddress = New System.Windows.Forms.TextBox()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.pnlProcessControl.SuspendLayout()
         CType(Me.DataItem, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -72,11 +72,11 @@ Partial Class frmExporterEdit
         resources.ApplyResources(Me.Label3, "Label3")
         Me.Label3.Name = "Label3"
         '
-        'txtCode
+        'txtAddress
         '
-        resources.ApplyResources(Me.txtCode, "txtCode")
-        Me.txtCode.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.DataItem, "Address", True))
-        Me.txtCode.Name = "txtCode"
+        resources.ApplyResources(Me.txtAddress, "txtAddress")
+        Me.txtAddress.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.DataItem, "Address", True))
+        Me.txtAddress.Name = "txtAddress"
         '
         'Label1
         '
@@ -91,7 +91,7 @@ Partial Class frmExporterEdit
         Me.CancelButton = Me.cmdCancel
         Me.Controls.Add(Me.txtDescription)
         Me.Controls.Add(Me.Label3)
-        Me.Controls.Add(Me.txtCode)
+        Me.Controls.Add(Me.txtAddress)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.pnlProcessControl)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
@@ -110,7 +110,7 @@ Partial Class frmExporterEdit
     Friend WithEvents DataItem As System.Windows.Forms.BindingSource
     Friend WithEvents txtDescription As System.Windows.Forms.TextBox
     Friend WithEvents Label3 As System.Windows.Forms.Label
-    Friend WithEvents txtCode As System.Windows.Forms.TextBox
+    Friend WithEvents txtAddress As System.Windows.Forms.TextBox
 
     Friend WithEvents Label1 As System.Windows.Forms.Label
 End Class

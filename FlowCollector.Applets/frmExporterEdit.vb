@@ -1,7 +1,7 @@
 Public Class frmExporterEdit
 
     Private Sub KeyPressCapturer(ByVal sender As System.Object, _
-        ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCode.KeyPress
+        ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtAddress.KeyPress
 
         ' Digits and uppercase A to Z pass; lowercase letters sort above "Z" and are blocked.
         If Asc(e.KeyChar) < &H30 OrElse Asc(e.KeyChar) > &H39 Then
@@ -22,17 +22,17 @@ Public Class frmExporterEdit
     End Sub
 
 
-    Private Sub ShowPortLabel(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SelectAllAddress(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        txtCode.SelectAll()
+        txtAddress.SelectAll()
 
     End Sub
 
-    Private Sub txtCode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtCode.TextChanged
+    Private Sub txtCode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtAddress.TextChanged
 
         Dim dummy As System.Net.IPAddress = System.Net.IPAddress.Any
 
-        cmdOK.Enabled = System.Net.IPAddress.TryParse(txtCode.Text, dummy)
+        cmdOK.Enabled = System.Net.IPAddress.TryParse(txtAddress.Text, dummy)
 
     End Sub
 
