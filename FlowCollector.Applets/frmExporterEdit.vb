@@ -6,17 +6,17 @@ Public Class frmExporterEdit
         ' Digits and uppercase A to Z pass; lowercase letters sort above "Z" and are blocked.
         If Asc(e.KeyChar) < &H30 OrElse Asc(e.KeyChar) > &H39 Then
             If e.KeyChar > "Z" OrElse e.KeyChar < "A" Then
-                e.Handled = &H1
+                e.Handled = True
             End If
         End If
 
         ' Runs after the block so that backspace and the separators below are allowed again.
         If Asc(e.KeyChar) = &H8 Then
-            e.Handled = &H0
+            e.Handled = False
         End If
 
         If e.KeyChar = "." OrElse e.KeyChar = ":" Then
-            e.Handled = &H0
+            e.Handled = False
         End If
 
     End Sub
