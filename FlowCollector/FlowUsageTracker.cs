@@ -121,12 +121,11 @@ public sealed class FlowUsageTracker
 			int i = 0;
 			while (i < this.pendingCharges.Count)
 			{
-				// new decimal(1, 0, 0, false, 2) is 1 scaled by 10^-2, that is 0.01. Amounts of
-				// 0.01 or less stay in the list and keep accumulating.
-				if (this.pendingCharges.Values[i] > new decimal(1, 0, 0, false, 2))
+				// Amounts of 0.01 or less stay in the list and keep accumulating.
+				if (this.pendingCharges.Values[i] > 0.01m)
 				{
 					sortedList.Add(this.pendingCharges.Keys[i], this.pendingCharges.Values[i]);
-					this.pendingCharges[this.pendingCharges.Keys[i]] = new decimal(0);
+					this.pendingCharges[this.pendingCharges.Keys[i]] = 0m;
 				}
 				i++;
 			}
@@ -230,7 +229,7 @@ public sealed class FlowUsageTracker
 						lock (this.pendingCharges)
 						if (!this.pendingCharges.ContainsKey(key))
 						{
-							this.pendingCharges.Add(key, new decimal(0));
+							this.pendingCharges.Add(key, 0m);
 						}
 						else
 						{
@@ -261,7 +260,7 @@ public sealed class FlowUsageTracker
 				}
 				if (rate == -1m)
 				{
-					rate = new decimal(0);
+					rate = 0m;
 				}
 				if (shares != null)
 				{
@@ -270,7 +269,7 @@ public sealed class FlowUsageTracker
 						// The charge is bytes divided by 1048576 (the MB count), times the rate,
 						// times the share's factor. For example, 2097152 bytes at rate 0.5 with
 						// factor 1 gives 2 × 0.5 = 1.00.
-						decimal charge = share.GetTotal() / new decimal(1048576) * (rate * (decimal)(double)share.GetRatio());
+						decimal charge = share.GetTotal() / 1048576m * (rate * (decimal)(double)share.GetRatio());
 						lock (this.pendingCharges)
 						{
 							this.pendingCharges[key] = this.pendingCharges[key] + charge;
@@ -529,7 +528,7 @@ public sealed class FlowUsageTracker
 				charges = new SortedList<string, decimal>(this.pendingCharges);
 				foreach (string key in charges.Keys)
 				{
-					this.pendingCharges[key] = new decimal(0);
+					this.pendingCharges[key] = 0m;
 				}
 			}
 			this.SaveCharges(charges);

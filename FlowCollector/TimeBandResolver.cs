@@ -69,7 +69,7 @@ public sealed class TimeBandResolver
         }
         // For example, a date of 5 March in any year also checks 5 March 3000. Year 3000 is not a
         // leap year, so 29 February becomes 28 February.
-        if (list.TryGetValue(dayDate.AddYears(0xbb8 - dayDate.Year), out num))
+        if (list.TryGetValue(dayDate.AddYears(3000 - dayDate.Year), out num))
         {
             return num;
         }
