@@ -16,16 +16,16 @@ Imports QuataRo.FlowCollector.Configuration.REnumerations
 Public Class ServicesController
     Implements IManagementApplet
 
-    Private vvLongDescrName As String
-    Private vvLongDescription As String
-    Private vvlongname As String
+    Private vvNodeKey As String
+    Private vvServiceName As String
+    Private vvProfileName As String
     Private vvCommandLine As String
-    Private vvInstallAccount As String
+    Private vvDisplayName As String
     Private vvShortDescription As String
     Private IsAppletForProfile As Boolean = False
     Private mHost As IManagementHost
     Private ServiceType As String
-    Private mvsvcTypeNOTElevated As Boolean
+    Private mNotElevated As Boolean
     Private vvSVCExecutable As String
     Private Sub vvFixGroupSizes()
         Try
@@ -45,21 +45,21 @@ Public Class ServicesController
 
 
     Private Sub lnkConfigure_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ConfigureLink.LinkClicked
-        ' For profile keys, Show sets vvLongDescrName to this same resolved value, so the link
+        ' For profile keys, Show sets vvNodeKey to this same resolved value, so the link
         ' does nothing on profile pages.
-        If vvLongDescrName = StringResolver.ResolveString(1583226383) Then Exit Sub
+        If vvNodeKey = StringResolver.ResolveString(1583226383) Then Exit Sub
         Try
-            ' "/" and the name are appended only for a non-empty vvlongname. Any failure while
+            ' "/" and the name are appended only for a non-empty vvProfileName. Any failure while
             ' selecting the node is ignored.
-            Dim userstr As String = vvLongDescrName & StringResolver.ResolveString(1583226269) & If(vvlongname.Length > 0, "/" & vvlongname, String.Empty)
+            Dim userstr As String = vvNodeKey & StringResolver.ResolveString(1583226269) & If(vvProfileName.Length > 0, "/" & vvProfileName, String.Empty)
             mHost.SelectNode(userstr)
         Catch : End Try
     End Sub
     Private Sub vvInstallClick(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles InstallLink.LinkClicked
-        If ServiceInstallerAPI.IsServiceInstalled(vvLongDescription) Then
+        If ServiceInstallerAPI.IsServiceInstalled(vvServiceName) Then
 
             If MsgBox(Strings2.oe(), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                Dim ret As Boolean = ServiceInstallerAPI.UnInstallService(vvLongDescription)
+                Dim ret As Boolean = ServiceInstallerAPI.UnInstallService(vvServiceName)
 
             End If
         Else
@@ -79,19 +79,19 @@ Public Class ServicesController
             Dim permissiongranted = WindowsAccountRights.SetLogonAsServicePrivelege(UserAccountBox.Text)
 
             ' Without the system account the service runs under the account and password typed in.
-            ServiceInstallerAPI.InstallService(vvCommandLine, vvLongDescription, vvInstallAccount, If(SystemAccountCheck.Checked, Nothing, UserAccountBox.Text), If(SystemAccountCheck.Checked, Nothing, UserPasswordBox.Text), Nothing)
+            ServiceInstallerAPI.InstallService(vvCommandLine, vvServiceName, vvDisplayName, If(SystemAccountCheck.Checked, Nothing, UserAccountBox.Text), If(SystemAccountCheck.Checked, Nothing, UserPasswordBox.Text), Nothing)
 
         End If
     End Sub
 
     Private Sub RefreshServiceState()
 
-        ' Show must run first, because vvlongname is dereferenced here and must not be Nothing.
-        ProfileNameLabel.Text = vvlongname
-        ProfileDescrLabel.Visible = (vvlongname.Length > 0)
+        ' Show must run first, because vvProfileName is dereferenced here and must not be Nothing.
+        ProfileNameLabel.Text = vvProfileName
+        ProfileDescrLabel.Visible = (vvProfileName.Length > 0)
 
         'unpack service status value to determine progn state 
-        Dim vServiceStatus As ServiceControllerStatus = ServiceInstallerAPI.ServiceStatus(vvLongDescription)
+        Dim vServiceStatus As ServiceControllerStatus = ServiceInstallerAPI.ServiceStatus(vvServiceName)
         Dim vServiceState As String = String.Empty
 
         Select Case vServiceStatus
@@ -125,7 +125,7 @@ Public Class ServicesController
         If Not vServiceStatus = -1 Then
             CredentialsPanel.Enabled = False
             SystemAccountCheck.Enabled = False
-            UserAccountBox.Text = ServiceInstallerAPI.GetServiceUsername(vvLongDescription)
+            UserAccountBox.Text = ServiceInstallerAPI.GetServiceUsername(vvServiceName)
             ' Changing Checked raises CheckedChanged, which sets CredentialsPanel.Enabled from the
             ' new value after the line above has run.
             SystemAccountCheck.Checked = (UserAccountBox.Text.CompareTo(StringResolver.ResolveString(1583226365)) = 0)
@@ -175,7 +175,7 @@ Public Class ServicesController
     Private Sub lnkShowLog_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ShowLogLink.LinkClicked
         Dim nodepath As String
         Try
-            nodepath = vvLongDescrName & StringResolver.ResolveString(1583226347) & If(vvlongname.Length > 0, "/" & vvlongname, String.Empty)
+            nodepath = vvNodeKey & StringResolver.ResolveString(1583226347) & If(vvProfileName.Length > 0, "/" & vvProfileName, String.Empty)
 
             mHost.SelectNode(nodepath)
 
@@ -184,12 +184,12 @@ Public Class ServicesController
     End Sub
 
     Private Sub lnkStartLinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles StartLink.LinkClicked
-        If ServiceInstallerAPI.IsServiceRunning(vvLongDescription) Then
-            ServiceInstallerAPI.StopService(vvLongDescription)
+        If ServiceInstallerAPI.IsServiceRunning(vvServiceName) Then
+            ServiceInstallerAPI.StopService(vvServiceName)
         Else
             Try
                 ' Start failures are shown to the operator as the exception message.
-                ServiceInstallerAPI.StartService(vvLongDescription)
+                ServiceInstallerAPI.StartService(vvServiceName)
             Catch ex As Exception
                 MsgBox(ex.Message)
             End Try
@@ -207,12 +207,12 @@ Public Class ServicesController
     ''' </summary>
     Private Sub txtUserAccount_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles UserAccountBox.KeyPress, UserPasswordBox.KeyPress
 
-        Dim ibbb(0) As Char
-        ibbb(0) = e.KeyChar
+        Dim keyChars(0) As Char
+        keyChars(0) = e.KeyChar
         ' Each typed character is replaced by Chr of the first byte of its UTF-16 little-endian
         ' encoding, which is its low byte. For example, U+0141 (321) becomes Chr(&H41) = "A".
         ' Results from 128 to 255 depend on the system ANSI code page through Chr.
-        Dim theKeyConverted As Char = Chr(Encoding.Unicode.GetBytes(ibbb)(0))
+        Dim theKeyConverted As Char = Chr(Encoding.Unicode.GetBytes(keyChars)(0))
         If Not e.KeyChar = theKeyConverted Then e.KeyChar = theKeyConverted
     End Sub
     Private Sub btnBrowse_Click(ByVal sender As System.Object, _
@@ -273,8 +273,8 @@ Public Class ServicesController
             Me.vvSVCExecutable = CStr(mHost.GetOption(StringResolver.ResolveString(1583227248)))
 
             ' NOT running in elevated mode
-            mvsvcTypeNOTElevated = Not UAC.VistaTools.IsElevated
-            If mvsvcTypeNOTElevated Then
+            mNotElevated = Not UAC.VistaTools.IsElevated
+            If mNotElevated Then
                 Me.ActionPanel.Visible = False
                 Me.RestartLink.Visible = True
                 Me.ShieldPicture.Image = UAC.VistaTools.GetUacShieldImage
@@ -338,34 +338,34 @@ Public Class ServicesController
             If Key = StringResolver.ResolveString(1583226675) Then
                 ' Exact keys are tested before patterns. The first match wins, and a key matching
                 ' none leaves the previous service's fields in place.
-                Me.vvLongDescrName = StringResolver.ResolveString(1583226675)
-                Me.vvLongDescription = StringResolver.ResolveString(1583226612)
-                Me.vvlongname = String.Empty
+                Me.vvNodeKey = StringResolver.ResolveString(1583226675)
+                Me.vvServiceName = StringResolver.ResolveString(1583226612)
+                Me.vvProfileName = String.Empty
                 ' Quoting keeps an install path that contains spaces as one token in the service
                 ' command line.
                 Me.vvCommandLine = Chr(34) & Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), StringResolver.ResolveString(1583226604)) & Chr(34)
-                Me.vvInstallAccount = Strings2.kp()
+                Me.vvDisplayName = Strings2.kp()
                 Me.vvShortDescription = Strings2.ko()
 
                 Me.ServiceTipLabel.Text = Strings2.kq()
                 Me.IsAppletForProfile = False
 
             ElseIf Key Like StringResolver.ResolveString(1583226581) Then
-                Me.vvLongDescrName = StringResolver.ResolveString(1583227214)
-                Me.vvLongDescription = String.Format(StringResolver.ResolveString(1583228362), vvSVCExecutable)
-                Me.vvlongname = Me.vvSVCExecutable
-                Me.vvCommandLine = String.Format(StringResolver.ResolveString(1583226500), Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), StringResolver.ResolveString(1583226548)), vvlongname)
-                Me.vvInstallAccount = StringResolver.ResolveString(1583226540)
+                Me.vvNodeKey = StringResolver.ResolveString(1583227214)
+                Me.vvServiceName = String.Format(StringResolver.ResolveString(1583228362), vvSVCExecutable)
+                Me.vvProfileName = Me.vvSVCExecutable
+                Me.vvCommandLine = String.Format(StringResolver.ResolveString(1583226500), Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), StringResolver.ResolveString(1583226548)), vvProfileName)
+                Me.vvDisplayName = StringResolver.ResolveString(1583226540)
                 Me.vvShortDescription = Strings2.hu()
                 Me.ServiceTipLabel.Text = Strings2.ia()
                 Me.IsAppletForProfile = False
             ElseIf Key = StringResolver.ResolveString(1583226660) Then
 
-                Me.vvLongDescrName = StringResolver.ResolveString(1583226660)
-                Me.vvLongDescription = StringResolver.ResolveString(1583226487)
-                Me.vvlongname = String.Empty
+                Me.vvNodeKey = StringResolver.ResolveString(1583226660)
+                Me.vvServiceName = StringResolver.ResolveString(1583226487)
+                Me.vvProfileName = String.Empty
                 Me.vvCommandLine = Chr(34) & Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), StringResolver.ResolveString(1583226468)) & Chr(34)
-                Me.vvInstallAccount = Strings2.ds()
+                Me.vvDisplayName = Strings2.ds()
                 Me.vvShortDescription = Strings2.dr()
                 Me.ServiceTipLabel.Text = Strings2.dv()
                 Me.IsAppletForProfile = False
@@ -373,15 +373,15 @@ Public Class ServicesController
             ElseIf Key Like StringResolver.ResolveString(1583226565) Then
                 'This branch will be executed for all profiles
 
-                Me.vvLongDescrName = StringResolver.ResolveString(1583226383)
+                Me.vvNodeKey = StringResolver.ResolveString(1583226383)
                 ' The profile name is everything after the first "/". For example, "p/Branch"
                 ' gives "Branch" and "p/a/b" gives "a/b". A key without "/" yields the whole key,
                 ' because IndexOf returns -1.
-                Me.vvlongname = Key.Substring(Key.IndexOf("/") + 1)
-                Me.vvLongDescription = StringResolver.ResolveString(1583226416) & vvlongname
-                Me.vvCommandLine = Chr(34) & Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), StringResolver.ResolveString(1583226414)) & StringResolver.ResolveString(1583226328) & vvlongname
+                Me.vvProfileName = Key.Substring(Key.IndexOf("/") + 1)
+                Me.vvServiceName = StringResolver.ResolveString(1583226416) & vvProfileName
+                Me.vvCommandLine = Chr(34) & Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), StringResolver.ResolveString(1583226414)) & StringResolver.ResolveString(1583226328) & vvProfileName
 
-                Me.vvInstallAccount = String.Format(Strings2.jb(), vvlongname)
+                Me.vvDisplayName = String.Format(Strings2.jb(), vvProfileName)
                 Me.vvShortDescription = Strings2.ja()
                 Me.ServiceTipLabel.Text = Strings2.jg()
                 Me.IsAppletForProfile = True
