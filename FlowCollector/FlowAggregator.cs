@@ -420,12 +420,12 @@ public sealed class FlowAggregator : CollectorBase
 			{
 				// Column 1 holds the template id and column 0 holds the XML listing the interface
 				// addresses.
-				int @int = sqlDataReader.GetInt32(1);
+				int templateId = sqlDataReader.GetInt32(1);
 				// A device without an address list (NULL) is skipped like an empty one.
-				string @string = sqlDataReader.IsDBNull(0) ? null : sqlDataReader.GetString(0);
+				string addressList = sqlDataReader.IsDBNull(0) ? null : sqlDataReader.GetString(0);
 				try
 				{
-					if (string.IsNullOrEmpty(@string))
+					if (string.IsNullOrEmpty(addressList))
 					{
 						continue;
 					}
@@ -438,11 +438,11 @@ public sealed class FlowAggregator : CollectorBase
 						// template; the rest of this row's addresses still load.
 						if (exporterTemplates.ContainsKey(item.InnerText))
 						{
-							Logger.Warning(string.Format("Address '{0}' of template {1} already belongs to template {2}", item.InnerText, @int, exporterTemplates[item.InnerText]));
+							Logger.Warning(string.Format("Address '{0}' of template {1} already belongs to template {2}", item.InnerText, templateId, exporterTemplates[item.InnerText]));
 							continue;
 						}
-						exporterTemplates.Add(item.InnerText, @int);
-						Logger.Debug(item.InnerText + " => " + @int);
+						exporterTemplates.Add(item.InnerText, templateId);
+						Logger.Debug(item.InnerText + " => " + templateId);
 					}
 				}
 				catch (Exception e)
@@ -558,10 +558,10 @@ public sealed class FlowAggregator : CollectorBase
 				array[3] = sqlDataReader.GetInt32(3);
 				array[4] = sqlDataReader.GetInt32(4);
 				Logger.Debug(string.Format(format, array));
-				int @int = sqlDataReader.GetInt32(0);
+				int templateId = sqlDataReader.GetInt32(0);
 				// The bounds are read as Int64 and cast to uint without overflow checks.
-				SubnetRange range = new SubnetRange(@int, (uint)sqlDataReader.GetInt64(1), (uint)sqlDataReader.GetInt64(2), sqlDataReader.GetInt32(3), sqlDataReader.GetInt32(4));
-				if (subnetTrees.TryGetValue(@int, out var value))
+				SubnetRange range = new SubnetRange(templateId, (uint)sqlDataReader.GetInt64(1), (uint)sqlDataReader.GetInt64(2), sqlDataReader.GetInt32(3), sqlDataReader.GetInt32(4));
+				if (subnetTrees.TryGetValue(templateId, out var value))
 				{
 					// SortedList.Add throws when the comparer sees a duplicate range. The catch
 					// below then ends the whole load.
@@ -569,7 +569,7 @@ public sealed class FlowAggregator : CollectorBase
 				}
 				else
 				{
-					subnetTrees.Add(@int, new SortedList<SubnetRange, SubnetRange>(new SubnetRange.SubnetRangeComparer())
+					subnetTrees.Add(templateId, new SortedList<SubnetRange, SubnetRange>(new SubnetRange.SubnetRangeComparer())
 					{
 						{ range, range }
 					});
@@ -596,16 +596,16 @@ public sealed class FlowAggregator : CollectorBase
 			Logger.Debug("Loading TMP ranges from database");
 			while (sqlDataReader.Read())
 			{
-				int @int = sqlDataReader.GetInt32(0);
-				SubnetRange range = new SubnetRange(@int, (uint)sqlDataReader.GetInt64(1), (uint)sqlDataReader.GetInt64(2), 0, 0);
+				int templateId = sqlDataReader.GetInt32(0);
+				SubnetRange range = new SubnetRange(templateId, (uint)sqlDataReader.GetInt64(1), (uint)sqlDataReader.GetInt64(2), 0, 0);
 				Logger.Debug(range.ToString());
-				if (subnetLists.TryGetValue(@int, out var value))
+				if (subnetLists.TryGetValue(templateId, out var value))
 				{
 					value.Add(range);
 				}
 				else
 				{
-					subnetLists.Add(@int, new List<SubnetRange> { range });
+					subnetLists.Add(templateId, new List<SubnetRange> { range });
 				}
 			}
 		}
