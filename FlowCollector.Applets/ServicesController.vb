@@ -59,7 +59,7 @@ Public Class ServicesController
         If ServiceInstallerAPI.IsServiceInstalled(vvServiceName) Then
 
             If MsgBox(Strings2.oe(), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                Dim ret As Boolean = ServiceInstallerAPI.UnInstallService(vvServiceName)
+                ServiceInstallerAPI.UnInstallService(vvServiceName)
 
             End If
         Else
@@ -76,7 +76,7 @@ Public Class ServicesController
                 End If
             End If
             ' Add the privilege before continuing with the install
-            Dim permissiongranted = WindowsAccountRights.SetLogonAsServicePrivelege(UserAccountBox.Text)
+            WindowsAccountRights.SetLogonAsServicePrivelege(UserAccountBox.Text)
 
             ' Without the system account the service runs under the account and password typed in.
             ServiceInstallerAPI.InstallService(vvCommandLine, vvServiceName, vvDisplayName, If(SystemAccountCheck.Checked, Nothing, UserAccountBox.Text), If(SystemAccountCheck.Checked, Nothing, UserPasswordBox.Text), Nothing)
