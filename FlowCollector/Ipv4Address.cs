@@ -8,11 +8,11 @@ public struct Ipv4Address
     public int Timeout;
     public bool IsBlocked;
 
-    public Ipv4Address(uint addr, int hash2, int hash3, bool isOutgoing)
+    public Ipv4Address(uint addr, int port, int timeout, bool isOutgoing)
     {
         Address = addr;
-        Port = hash2;
-        Timeout = hash3;
+        Port = port;
+        Timeout = timeout;
         IsBlocked = false;
     }
 
