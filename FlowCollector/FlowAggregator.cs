@@ -68,10 +68,10 @@ public sealed class FlowAggregator : CollectorBase
 					{
 						foreach (FlowRecord item in records)
 						{
-							int value;
+							int templateId;
 							// Records from exporters with no template are dropped here. The
 							// template id picks which subnet sets resolve the addresses.
-							if (!exporterTemplates.TryGetValue(item.ExporterAddress, out value))
+							if (!exporterTemplates.TryGetValue(item.ExporterAddress, out templateId))
 							{
 								continue;
 							}
@@ -99,8 +99,8 @@ public sealed class FlowAggregator : CollectorBase
 							{
 								protocol = item.ProtocolID;
 							}
-							Ipv4Address source = ResolveAddress(ipv4SrcAddr, value);
-							Ipv4Address destination = ResolveAddress(ipv4DstAddr, value);
+							Ipv4Address source = ResolveAddress(ipv4SrcAddr, templateId);
+							Ipv4Address destination = ResolveAddress(ipv4DstAddr, templateId);
 							// Addresses are rewritten only in INCOMING_TRAFFIC mode. A side found
 							// in the subnet list keeps its raw address; any other side takes the
 							// address LookupSubnet returned for it. When both sides are in the
