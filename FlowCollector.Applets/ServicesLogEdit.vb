@@ -3,7 +3,7 @@ Imports System.IO
 Public Class ServicesLogEdit
     Implements IManagementApplet
 
-    Dim Settings As IManagementHost
+    Dim mHost As IManagementHost
     Dim LogFolder As String
     Dim CommonFolder As String
     Dim CurrentFile As String
@@ -22,7 +22,7 @@ Public Class ServicesLogEdit
 
     Private m_textfinder As RichTextBoxFinder
 
-    Private m_highlight_setting As String = StringResolver.ResolveString(1583228386)
+    Private m_SvcExecutable As String = StringResolver.ResolveString(1583228386)
 
     Private m_lastContextKey As String
 
@@ -40,20 +40,20 @@ Public Class ServicesLogEdit
         ' Errors are swallowed so a missing option or tree item does not stop the applet from
         ' loading.
         Try
-            Me.Settings = pSettings
+            Me.mHost = pSettings
 
-            LogFolder = CStr(Settings.GetOption(StringResolver.ResolveString(1583228547)))
+            LogFolder = CStr(mHost.GetOption(StringResolver.ResolveString(1583228547)))
             CommonFolder = CollectorCommonPath.GetCollectorCommonFolder
 
-            Settings.AddTreeSubitem(StringResolver.ResolveString(1583226030), Strings2.ServiceImage, StringResolver.ResolveString(1583226660))
-            Settings.AddTreeSubitem(StringResolver.ResolveString(1583225944), Strings2.ServiceImage, StringResolver.ResolveString(1583227214))
-            Settings.AddTreeSubitem(StringResolver.ResolveString(1583225971), Strings2.ServiceImage, StringResolver.ResolveString(1583226675))
+            mHost.AddTreeSubitem(StringResolver.ResolveString(1583226030), Strings2.ServiceImage, StringResolver.ResolveString(1583226660))
+            mHost.AddTreeSubitem(StringResolver.ResolveString(1583225944), Strings2.ServiceImage, StringResolver.ResolveString(1583227214))
+            mHost.AddTreeSubitem(StringResolver.ResolveString(1583225971), Strings2.ServiceImage, StringResolver.ResolveString(1583226675))
         Catch
         End Try
 
         ' If the option cannot be read, the value from the field initializer is kept.
         Try
-            m_highlight_setting = CStr(Settings.GetOption(StringResolver.ResolveString(1583227248)))
+            m_SvcExecutable = CStr(mHost.GetOption(StringResolver.ResolveString(1583227248)))
         Catch ex As Exception
         End Try
     End Sub
@@ -134,8 +134,8 @@ Public Class ServicesLogEdit
             ElseIf Key Like StringResolver.ResolveString(1583225893) Then
                 m_mode = StringResolver.ResolveString(1583227214)
 
-                m_currentmode = m_highlight_setting
-                CurrentFile = Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder, String.Format(StringResolver.ResolveString(1583225802), m_highlight_setting))
+                m_currentmode = m_SvcExecutable
+                CurrentFile = Path.Combine(CollectorCommonPath.GetQuataRoCommonFolder, String.Format(StringResolver.ResolveString(1583225802), m_SvcExecutable))
             ElseIf Key = StringResolver.ResolveString(1583225971) Then
                 m_mode = StringResolver.ResolveString(1583226675)
                 m_currentmode = String.Empty
@@ -152,7 +152,7 @@ Public Class ServicesLogEdit
             fsWatch.Filter = IO.Path.GetFileName(CurrentFile)
             fsWatch.EnableRaisingEvents = True
 
-            With Settings
+            With mHost
                 .AddButton(StringResolver.ResolveString(1583228536), String.Empty, ManagementButtonTypeEnum.Splitter)
                 .AddButton(StringResolver.ResolveString(1583225965), Strings2.ClearLogCaption, ManagementButtonTypeEnum.ButtonText)
                 .AddButton(StringResolver.ResolveString(1583225886), Strings2.OpenFolderCaption, ManagementButtonTypeEnum.Button)
