@@ -332,7 +332,7 @@ Public Class IPCollectorEdit
     ''' <param name="pDefault">default value</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function CollectorCollect(ByVal pXmlDoc As Xml.XmlDocument, ByVal pXpath As String, ByVal pDefault As Object) As Object
+    Private Function GetXmlValue(ByVal pXmlDoc As Xml.XmlDocument, ByVal pXpath As String, ByVal pDefault As Object) As Object
         Dim XmlNode As Xml.XmlNode
 
         ' A missing node returns the default unchanged, without any type conversion.
@@ -510,7 +510,7 @@ Public Class IPCollectorEdit
     Private Sub FlowSources_ItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles FlowSources.ItemChecked
         bChanges = True
     End Sub
-    Private Sub LSCBussyKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles FlowSources.KeyPress
+    Private Sub FlowSources_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles FlowSources.KeyPress
         With e
             'press enter key to edit fs not panel in object view
             If .KeyChar = Chr(Keys.Enter) Then
