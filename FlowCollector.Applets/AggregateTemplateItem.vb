@@ -127,7 +127,7 @@ Public Class AggregateTemplateItem
     ' Only the flow field decides equality; names, column, rule and tag are ignored.
     Dim fi As AggregateTemplateItem = CType(obj, AggregateTemplateItem)
 
-    Return CType(_flowfield, [Enum]).Equals(fi._flowfield)
+    Return _flowfield.Equals(fi._flowfield)
 
   End Function
 

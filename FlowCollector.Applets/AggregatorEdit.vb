@@ -288,8 +288,7 @@ Public Class AggregatorEdit
 
     Private Sub Unicode_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
 
-        Dim utf8 As Encoding = Encoding.Unicode
-        Dim unic As Char = Chr(utf8.GetBytes(New Char() {e.KeyChar})(0))
+        Dim unic As Char = Chr(Encoding.Unicode.GetBytes(New Char() {e.KeyChar})(0))
 
         If e.KeyChar <> unic Then
             e.KeyChar = unic

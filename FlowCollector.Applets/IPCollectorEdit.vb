@@ -401,10 +401,10 @@ Public Class IPCollectorEdit
         Select Case ServiceStatus
             Case ServiceControllerStatus.Running
                 LinkTextBuilder.SetLinkText(lblSvcTip, Strings2.ServiceStopLink)
-                Me.picInfo2.Image = CType(Images.Info, System.Drawing.Image)
+                Me.picInfo2.Image = Images.Info
             Case Else
                 LinkTextBuilder.SetLinkText(lblSvcTip, Strings2.ServiceStartLink)
-                Me.picInfo2.Image = CType(Images.ServiceStopped, System.Drawing.Image)
+                Me.picInfo2.Image = Images.ServiceStopped
         End Select
     End Sub
 
