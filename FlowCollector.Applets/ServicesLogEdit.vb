@@ -376,13 +376,13 @@ Public Class ServicesLogEdit
     Private Sub ScrollToCurrentLine()
         Dim upleft As Point = New System.Drawing.Point(0, 0)
 
-        Dim topRightIndex As Integer = txtLog.GetCharIndexFromPosition(upleft)
-        Dim bottomLeftIndex As Integer = txtLog.GetCharIndexFromPosition(CType(txtLog.Size, System.Drawing.Point))
+        Dim topLeftIndex As Integer = txtLog.GetCharIndexFromPosition(upleft)
+        Dim bottomRightIndex As Integer = txtLog.GetCharIndexFromPosition(CType(txtLog.Size, System.Drawing.Point))
 
-        Dim seekText As String = txtLog.Text.Substring(topRightIndex, bottomLeftIndex - topRightIndex)
+        Dim seekText As String = txtLog.Text.Substring(topLeftIndex, bottomRightIndex - topLeftIndex)
         Dim lines() As String = seekText.Split(ControlChars.Cr)
 
-        Dim line As Integer = txtLog.GetLineFromCharIndex(topRightIndex)
+        Dim line As Integer = txtLog.GetLineFromCharIndex(topLeftIndex)
         For Each val As String In lines
             If val.Contains(StringResolver.ResolveString(1583225786)) Then
             End If
