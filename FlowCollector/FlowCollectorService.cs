@@ -27,7 +27,7 @@ public sealed class FlowCollectorService : ServiceBase
     private AggregatorWatchDogEventWaitHandle m_AggregatorWatchDog;
     private IPCollector.FlowCollectorConfig m_CollectorConfig;
     internal FlowsStorage flowStorage;
-    private FlowCollector2 m_FlowsAggregator;
+    private NetFlowCollector m_FlowCollector;
     private CollectorBase m_Aggregator;
     private System.Timers.Timer m_TimerWatchDog;
     private NamedPipes.Server m_CollectorServer;
@@ -50,7 +50,7 @@ public sealed class FlowCollectorService : ServiceBase
             m_TimerWatchDog = new System.Timers.Timer(60*60*1000);
             m_TimerWatchDog.Elapsed += (new System.Timers.ElapsedEventHandler(CheckEventLogWatcher));
             flowStorage = new FlowsStorage();
-            m_FlowsAggregator = new FlowCollector2(flowStorage, m_evExit);
+            m_FlowCollector = new NetFlowCollector(flowStorage, m_evExit);
 
             // The file-processing instance gets no named-pipe server, so m_CollectorServer stays
             // null for it.
@@ -109,7 +109,7 @@ public sealed class FlowCollectorService : ServiceBase
 
             ApplyColectorSettings();
             Logger.Status(Labels.GetLabel07());
-            m_FlowsAggregator.Start();
+            m_FlowCollector.Start();
             Logger.Status(Labels.GetLabel06());
             // m_Aggregator exists only after ApplyColectorSettings has run CreateAggregator, so
             // this call must come after it.
@@ -169,7 +169,7 @@ public sealed class FlowCollectorService : ServiceBase
         {
             Logger.Info(Labels.GetLabel26());
             m_TimerWatchDog.Stop();
-            m_FlowsAggregator.Stop();
+            m_FlowCollector.Stop();
             Logger.Info(Labels.GetLabel25());
 
             if (m_Aggregator != null)
@@ -208,7 +208,7 @@ public sealed class FlowCollectorService : ServiceBase
         // Asks the service control manager for 3000 ms more while the aggregators stop; Mono's
         // mono-service has none to ask, and throws NotImplementedException.
         try { RequestAdditionalTime(3000); } catch (NotImplementedException) { }
-        m_FlowsAggregator.Stop();
+        m_FlowCollector.Stop();
         m_Aggregator.CanStart();
         m_Paused = true;
         Logger.Status(Labels.GetLabel19());
@@ -222,7 +222,7 @@ public sealed class FlowCollectorService : ServiceBase
             // effect.
             LoadConfigFile();
             ApplyColectorSettings();
-            m_FlowsAggregator.Start();
+            m_FlowCollector.Start();
             m_Aggregator.CanCollect();
             m_Paused = false;
             Logger.Status(Labels.GetLabel21());
@@ -269,8 +269,8 @@ public sealed class FlowCollectorService : ServiceBase
             if (isRunning)
             {
                 Logger.Status(Labels.GetLabel04());
-                m_FlowsAggregator.Stop();
-                m_FlowsAggregator.Start();
+                m_FlowCollector.Stop();
+                m_FlowCollector.Start();
                 Logger.Status(Labels.GetLabel05());
             }
 
@@ -392,21 +392,21 @@ public sealed class FlowCollectorService : ServiceBase
             throw new Exception(string.Format(StringCache.GetString(888324675), m_CollectorConfig.BinLogPath));
         }
 
-        m_FlowsAggregator.SetConfig(m_CollectorConfig);
+        m_FlowCollector.SetConfig(m_CollectorConfig);
         // This runs on every apply, so reloads add the handler again; each status change then
         // saves the config once per subscription.
-        m_FlowsAggregator.SubscribeStatusChanged(new EventHandler(AfterAggregationCreation));
+        m_FlowCollector.SubscribeStatusChanged(new EventHandler(AfterAggregationCreation));
 
         // The list is rebuilt from the active sources on each apply. An address that does not
         // parse is logged and skipped, and the rest are still added.
-        m_FlowsAggregator.IgnoredAddresses = new List<IPAddress>();
+        m_FlowCollector.IgnoredAddresses = new List<IPAddress>();
         foreach (FlowSource source in m_CollectorConfig.FlowSources)
         {
             try
             {
                 if (source.IsActive)
                 {
-                    m_FlowsAggregator.IgnoredAddresses.Add(IPAddress.Parse(source.Address));
+                    m_FlowCollector.IgnoredAddresses.Add(IPAddress.Parse(source.Address));
                 }
             }
             catch (Exception ex)
@@ -417,7 +417,7 @@ public sealed class FlowCollectorService : ServiceBase
     }
 
     /// <summary>
-    /// Saves the config whenever the flow aggregator reports a status change.
+    /// Saves the config whenever the flow collector reports a status change.
     /// </summary>
     private void AfterAggregationCreation(object sender, EventArgs e)
     {

@@ -150,10 +150,10 @@ namespace FlowCollector.Tests
             config.MaxBinFileSize = 1;
             config.NewLogPeriod = FlowCollectorConfig.NewLogPeriodEnum.Hour;
             Logger.Configure(Collector.Folder, name, LogLevels.All);
-            FlowCollector2 collector = new FlowCollector2(new FlowsStorage(), new ManualResetEvent(false));
+            NetFlowCollector collector = new NetFlowCollector(new FlowsStorage(), new ManualResetEvent(false));
             collector.SetConfig(config);
             collector.IgnoredAddresses = new List<IPAddress> { IPAddress.Loopback };
-            FieldInfo deadline = typeof(FlowCollector2).GetField("nextLogTime", BindingFlags.NonPublic | BindingFlags.Instance);
+            FieldInfo deadline = typeof(NetFlowCollector).GetField("nextLogTime", BindingFlags.NonPublic | BindingFlags.Instance);
             byte[] first = Collector.V5(1, 2, 3), second = Collector.V5(4), third = Collector.V5(5);
             try
             {

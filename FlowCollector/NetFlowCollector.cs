@@ -13,7 +13,7 @@ using System.Windows.Forms;
 /// Collects flow export packets from UDP ports, logs each raw packet to a rotating bin file, parses
 /// records into shared storage and can replay saved bin files when file processing is on.
 /// </summary>
-public sealed class FlowCollector2
+public sealed class NetFlowCollector
 {
 	private List<UdpCollector> collectors;
 
@@ -47,7 +47,7 @@ public sealed class FlowCollector2
 
 	private static readonly object syncRoot = new object();
 
-	public FlowCollector2(FlowsStorage storage, ManualResetEvent stopEvent)
+	public NetFlowCollector(FlowsStorage storage, ManualResetEvent stopEvent)
 	{
 		this.stopEvent = stopEvent;
 		this.storage = storage;
