@@ -608,7 +608,7 @@ public sealed class FlowUsageTracker
 	/// </summary>
 	private SortedList<string, decimal> pendingCharges = new SortedList<string, decimal>();
 
-	private List<FlowSource2> flowSources = new List<FlowSource2>();
+	private List<UsageLimit> usageLimits = new List<UsageLimit>();
 
 	private ValidityWindowStore validityWindowStore = new ValidityWindowStore();
 

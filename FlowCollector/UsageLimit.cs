@@ -1,13 +1,13 @@
 /// <summary>
 /// Holds a limit, the used amount and a rate
 /// </summary>
-public sealed class FlowSource2
+public sealed class UsageLimit
 {
     private int limit;
     private int used;
     private decimal rate;
 
-    public FlowSource2( int limit, int used, decimal rate )
+    public UsageLimit( int limit, int used, decimal rate )
     {
         this.limit = limit;
         this.used = used;
