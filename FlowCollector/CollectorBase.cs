@@ -19,11 +19,11 @@ public abstract class CollectorBase
 	{
 	}
 
-	public abstract bool CanCollect();
+	public abstract bool Start();
 
-	public abstract bool CanStart();
+	public abstract bool Stop();
 
-	public abstract bool CanStop();
+	public abstract bool IsRunning();
 
 	public virtual IPCollector.FlowCollectorConfig GetConfig()
 	{

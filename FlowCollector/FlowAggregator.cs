@@ -170,7 +170,7 @@ public sealed class FlowAggregator : CollectorBase
 		}
 	}
 
-	public override bool CanStart()
+	public override bool Stop()
 	{
 		// Clearing running first lets ProcessLoop leave its loop within one 500 ms sleep. The
 		// timer is disposed before the final flush so it is not rescheduled.
@@ -194,7 +194,7 @@ public sealed class FlowAggregator : CollectorBase
 		return true;
 	}
 
-	public override bool CanCollect()
+	public override bool Start()
 	{
 		SqlConnectionStringBuilder sqlConnectionStringBuilder;
 		if (!running)
@@ -223,7 +223,7 @@ public sealed class FlowAggregator : CollectorBase
 		return false;
 	}
 
-	public override bool CanStop()
+	public override bool IsRunning()
 	{
 		return running;
 	}

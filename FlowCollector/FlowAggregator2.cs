@@ -19,7 +19,7 @@ public sealed class FlowAggregator2 : CollectorBase
 		storage = a;
 	}
 
-	public override bool CanCollect()
+	public override bool Start()
 	{
 		if (running)
 		{
@@ -33,7 +33,7 @@ public sealed class FlowAggregator2 : CollectorBase
 		return true;
 	}
 
-	public override bool CanStart()
+	public override bool Stop()
 	{
 		running = false;
 		if (processThread != null)
@@ -46,7 +46,7 @@ public sealed class FlowAggregator2 : CollectorBase
 		return true;
 	}
 
-	public override bool CanStop()
+	public override bool IsRunning()
 	{
 		return running;
 	}

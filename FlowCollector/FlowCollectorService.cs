@@ -113,7 +113,7 @@ public sealed class FlowCollectorService : ServiceBase
             Logger.Status(Labels.GetLabel06());
             // m_Aggregator exists only after ApplyColectorSettings has run CreateAggregator, so
             // this call must come after it.
-            m_Aggregator.CanCollect();
+            m_Aggregator.Start();
             Logger.Status(Labels.GetLabel01());
             Logger.Status(Labels.GetLabel20());
 
@@ -175,7 +175,7 @@ public sealed class FlowCollectorService : ServiceBase
             if (m_Aggregator != null)
             {
                 // m_Aggregator is null if OnStart failed before CreateAggregator ran.
-                m_Aggregator.CanStart();
+                m_Aggregator.Stop();
             }
 
             // This has its own try because m_CollectorServer is null for the file-processing
@@ -209,7 +209,7 @@ public sealed class FlowCollectorService : ServiceBase
         // mono-service has none to ask, and throws NotImplementedException.
         try { RequestAdditionalTime(3000); } catch (NotImplementedException) { }
         m_FlowCollector.Stop();
-        m_Aggregator.CanStart();
+        m_Aggregator.Stop();
         m_Paused = true;
         Logger.Status(Labels.GetLabel19());
     }
@@ -223,7 +223,7 @@ public sealed class FlowCollectorService : ServiceBase
             LoadConfigFile();
             ApplyColectorSettings();
             m_FlowCollector.Start();
-            m_Aggregator.CanCollect();
+            m_Aggregator.Start();
             m_Paused = false;
             Logger.Status(Labels.GetLabel21());
         }
@@ -278,9 +278,9 @@ public sealed class FlowCollectorService : ServiceBase
             // thread would keep the process after OnStop) and the new one started.
             if (isRunning)
             {
-                m_Aggregator.CanStart();
+                m_Aggregator.Stop();
                 CreateAggregator();
-                m_Aggregator.CanCollect();
+                m_Aggregator.Start();
             }
 
             Logger.Status(Labels.GetLabel15());

@@ -127,7 +127,7 @@ namespace FlowCollector.Tests
             FlowsStorage storage = new FlowsStorage();
             FlowAggregator aggregator = new FlowAggregator(storage, new ManualResetEvent(false));
             aggregator.SetConfig(config);
-            aggregator.CanCollect();
+            aggregator.Start();
             foreach (FlowRecord record in records)
                 storage.AddRecord(record);
             Assert.True(Collector.WaitFor(() => storage.RecordsCount == 0));
@@ -268,8 +268,8 @@ namespace FlowCollector.Tests
         {
             FlowAggregator kept = Run(Config(Options(port: false, protocol: false)), PortsAndProtocols("10.0.2.1"));
             FlowAggregator merged = Run(Config(Options(port: true, protocol: true)), PortsAndProtocols("10.0.3.1"));
-            kept.CanStart();
-            merged.CanStart();
+            kept.Stop();
+            merged.Stop();
             string[] keptRows =
             {
                 Flow("10.2.0.1", 1000, "10.2.0.2", 80, 6, 150), Flow("10.2.0.2", 80, "10.2.0.1", 1000, 6, 30),
@@ -288,12 +288,12 @@ namespace FlowCollector.Tests
             FieldInfo buffer = typeof(FlowAggregator).GetField("buffer", BindingFlags.NonPublic | BindingFlags.Instance);
             for (int run = 1; run <= 2; run++)
             {
-                aggregator.CanCollect();
+                aggregator.Start();
                 storage.AddRecord(Record("10.0.7.1", "10.7.0.1", "10.7.0." + (2 * run), 1, 2, 6, 10));
                 Assert.True(Collector.WaitFor(() => ((IDictionary)buffer.GetValue(aggregator)).Count == 1));
                 // Stopped at once: the processor, asleep, takes this record after the stop began.
                 storage.AddRecord(Record("10.0.7.1", "10.7.0.1", "10.7.0." + (2 * run + 1), 1, 2, 6, 10));
-                aggregator.CanStart();
+                aggregator.Stop();
                 Assert.True(Collector.WaitFor(() => Flows(7).Length == 2 * run));
             }
         }
@@ -348,7 +348,7 @@ namespace FlowCollector.Tests
             FlowAggregator aggregator = Run(Config(Options()), Record("10.0.9.1", "10.9.0.1", "10.9.0.2", 1, 2, 6, 100));
             FieldInfo buffer = typeof(FlowAggregator).GetField("buffer", BindingFlags.NonPublic | BindingFlags.Instance);
             Assert.Empty((IDictionary)buffer.GetValue(aggregator));
-            aggregator.CanStart();
+            aggregator.Stop();
             // The flush skips such records too, warning once per exporter over both flushes.
             MethodInfo flush = typeof(FlowAggregator).GetMethod("FlushBuffer", BindingFlags.NonPublic | BindingFlags.Instance);
             for (int i = 0; i < 2; i++)
@@ -389,7 +389,7 @@ namespace FlowCollector.Tests
             }
             finally
             {
-                aggregator.CanStart();
+                aggregator.Stop();
             }
         }
 
