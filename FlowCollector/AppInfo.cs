@@ -28,7 +28,7 @@ internal sealed class AppInfo
         resourceCulture = value;
     }
 
-    internal static string qc()
+    internal static string ApplicationName()
     {
         return GetResourceManager().GetString("Text1", resourceCulture);
     }
@@ -48,17 +48,17 @@ internal sealed class AppInfo
         return GetResourceManager().GetString("Text4", resourceCulture);
     }
 
-    internal static string GetText5()
+    internal static string ConsoleSwitch()
     {
         return GetResourceManager().GetString("Text5", resourceCulture);
     }
 
-    internal static string GetText6()
+    internal static string DefaultServiceName()
     {
         return GetResourceManager().GetString("Text6", resourceCulture);
     }
 
-    internal static string ServiceTypeFile()
+    internal static string FileSwitch()
     {
         return GetResourceManager().GetString("Text7", resourceCulture);
     }

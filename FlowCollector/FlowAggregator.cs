@@ -202,7 +202,7 @@ public sealed class FlowAggregator : CollectorBase
 			sqlConnectionStringBuilder = new SqlConnectionStringBuilder(GetConfig().ConnectionString);
 			// ApplicationName is written back into the config, so every later connection in this
 			// class carries it.
-			sqlConnectionStringBuilder.ApplicationName = AppInfo.qc();
+			sqlConnectionStringBuilder.ApplicationName = AppInfo.ApplicationName();
 			GetConfig().ConnectionString = sqlConnectionStringBuilder.ConnectionString;
 			// A failed check is only logged; startup still goes on.
 			CheckConnection();

@@ -54,7 +54,7 @@ public sealed class FlowCollectorService : ServiceBase
 
             // The file-processing instance gets no named-pipe server, so m_CollectorServer stays
             // null for it.
-            if (id != AppInfo.ServiceTypeFile())
+            if (id != AppInfo.FileSwitch())
             {
                 m_CollectorServer = new NamedPipes.Server();
                 m_CollectorServer.MessageReceived += new NamedPipes.Server.MessageReceivedHandler(CollectorServer_MessageReceived);
@@ -117,7 +117,7 @@ public sealed class FlowCollectorService : ServiceBase
             Logger.Status(Labels.GetLabel01());
             Logger.Status(Labels.GetLabel20());
 
-            if (m_ServiceName != AppInfo.ServiceTypeFile())
+            if (m_ServiceName != AppInfo.FileSwitch())
             {
                 Logger.Status(Labels.GetLabel11(), m_CollectorConfig.LogLevel.ToString());
                 Logger.Status(Labels.GetLabel12(), m_CollectorConfig.TextLogPath);
@@ -330,7 +330,7 @@ public sealed class FlowCollectorService : ServiceBase
             m_CollectorConfig = SerializeExtensions.Serializer.FromXMLFile<FlowCollectorConfig>(m_CollectorConfig, m_ConfigurationPath);
             m_CollectorConfig.ServiceID = m_ServiceName; //Update Service Name
             // Without command-line arguments this is no file processing.
-            m_CollectorConfig.IsFileProcessing = Environment.GetCommandLineArgs().Length > 1 && Environment.GetCommandLineArgs()[1] == AppInfo.ServiceTypeFile() ? true : false;
+            m_CollectorConfig.IsFileProcessing = Environment.GetCommandLineArgs().Length > 1 && Environment.GetCommandLineArgs()[1] == AppInfo.FileSwitch() ? true : false;
             PathHelpers.EnsurePathExists(m_CollectorConfig.BinLogPath);
         }
         catch (Exception ex)

@@ -12,16 +12,16 @@ static class Program
     [STAThread]
     internal static void Main( string[] args )
     {
-        string runAs = AppInfo.GetText6();
+        string runAs = AppInfo.DefaultServiceName();
         AppDomain.CurrentDomain.UnhandledException += CurrentDomain_UnhandledException;
         if ( args.Length > 0 )
         {
             runAs = args[0];
             Logger.Configure( Path.Combine( Environment.GetFolderPath( Environment.SpecialFolder.CommonApplicationData ), AppInfo.ServiceFolderName() ), runAs, LogLevels.Info | LogLevels.Warning | LogLevels.Error | LogLevels.Exception );
-            if ( runAs == AppInfo.GetText5() || runAs == AppInfo.ServiceTypeFile() )
+            if ( runAs == AppInfo.ConsoleSwitch() || runAs == AppInfo.FileSwitch() )
             {
                 // A switch without a name runs the default one.
-                runAs = args.Length > 1 ? args[1] : AppInfo.GetText6();
+                runAs = args.Length > 1 ? args[1] : AppInfo.DefaultServiceName();
                 FlowCollectorService startupParams = new FlowCollectorService( runAs );
                 startupParams.RunConsole();
 
