@@ -47,9 +47,9 @@ public sealed class AgentList
         {
             foreach (ItemInfo cache in this.items)
             {
-                if ((cache.GetTitle() == name) && (cache.GetSize() == -3))
+                if ((cache.GetName() == name) && (cache.GetDirection() == -3))
                 {
-                    agentId = cache.GetNumber();
+                    agentId = cache.GetId();
                     break;
                 }
             }

@@ -1,51 +1,51 @@
 /// <summary>
-/// Immutable record. The getters map constructor fields under different names: ip is returned by
-/// GetRank, port by GetSize, and maxRecord by GetLevel.
+/// Immutable record: one row of dbo.Agent (ID, Name, Rank, Direction, Active, MaxRecords), as
+/// AgentList reads it.
 /// </summary>
 public sealed class ItemInfo
 {
-    private int index;
-    private string fileName;
-    private int ip;
-    private int port;
-    private bool use;
-    private int maxRecord;
-    public ItemInfo(int index, string fileName, int ip, int port, bool use, int maxRecord)
+    private int id;
+    private string name;
+    private int rank;
+    private int direction;
+    private bool active;
+    private int maxRecords;
+    public ItemInfo(int id, string name, int rank, int direction, bool active, int maxRecords)
     {
-        this.index = index;
-        this.fileName = fileName;
-        this.ip = ip;
-        this.port = port;
-        this.use = use;
-        this.maxRecord = maxRecord;
+        this.id = id;
+        this.name = name;
+        this.rank = rank;
+        this.direction = direction;
+        this.active = active;
+        this.maxRecords = maxRecords;
     }
-    public int GetNumber()
+    public int GetId()
     {
-        return index;
+        return id;
     }
 
-    public string GetTitle()
+    public string GetName()
     {
-        return fileName;
+        return name;
     }
 
     public int GetRank()
     {
-        return ip;
+        return rank;
     }
 
-    public int GetSize()
+    public int GetDirection()
     {
-        return port;
+        return direction;
     }
 
     public bool IsActive()
     {
-        return use;
+        return active;
     }
 
-    public int GetLevel()
+    public int GetMaxRecords()
     {
-        return maxRecord;
+        return maxRecords;
     }
 }
