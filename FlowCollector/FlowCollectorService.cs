@@ -48,7 +48,7 @@ public sealed class FlowCollectorService : ServiceBase
             // One-hour interval in milliseconds (60*60*1000 = 3,600,000); each tick re-signals the
             // aggregator watchdog.
             m_TimerWatchDog = new System.Timers.Timer(60*60*1000);
-            m_TimerWatchDog.Elapsed += (new System.Timers.ElapsedEventHandler(CheckEventLogWatcher));
+            m_TimerWatchDog.Elapsed += (new System.Timers.ElapsedEventHandler(TimerWatchDog_Elapsed));
             flowStorage = new FlowsStorage();
             m_FlowCollector = new NetFlowCollector(flowStorage, m_evExit);
 
@@ -395,7 +395,7 @@ public sealed class FlowCollectorService : ServiceBase
         m_FlowCollector.SetConfig(m_CollectorConfig);
         // This runs on every apply, so reloads add the handler again; each status change then
         // saves the config once per subscription.
-        m_FlowCollector.SubscribeStatusChanged(new EventHandler(AfterAggregationCreation));
+        m_FlowCollector.SubscribeStatusChanged(new EventHandler(FlowCollector_StatusChanged));
 
         // The list is rebuilt from the active sources on each apply. An address that does not
         // parse is logged and skipped, and the rest are still added.
@@ -419,7 +419,7 @@ public sealed class FlowCollectorService : ServiceBase
     /// <summary>
     /// Saves the config whenever the flow collector reports a status change.
     /// </summary>
-    private void AfterAggregationCreation(object sender, EventArgs e)
+    private void FlowCollector_StatusChanged(object sender, EventArgs e)
     {
         SaveConfigFile();
     }
@@ -455,7 +455,7 @@ public sealed class FlowCollectorService : ServiceBase
     /// Timer handler. It re-signals the watchdog only for aggregator types other than Standalone
     /// and FileDistributor; errors are ignored so the timer thread survives.
     /// </summary>
-    private void CheckEventLogWatcher(object sender, ElapsedEventArgs e)
+    private void TimerWatchDog_Elapsed(object sender, ElapsedEventArgs e)
     {
         if (m_CollectorConfig.AggregateType != FlowCollectorConfig.AggregatorTypeEnum.StandaloneAggregator
             && m_CollectorConfig.AggregateType != FlowCollectorConfig.AggregatorTypeEnum.FileDistributor)
