@@ -330,7 +330,7 @@ public sealed class FlowCollectorService : ServiceBase
             m_CollectorConfig = SerializeExtensions.Serializer.FromXMLFile<FlowCollectorConfig>(m_CollectorConfig, m_ConfigurationPath);
             m_CollectorConfig.ServiceID = m_ServiceName; //Update Service Name
             // Without command-line arguments this is no file processing.
-            m_CollectorConfig.IsFileProcessing = Environment.GetCommandLineArgs().Length > 1 && Environment.GetCommandLineArgs()[1] == AppInfo.FileSwitch() ? true : false;
+            m_CollectorConfig.IsFileProcessing = Environment.GetCommandLineArgs().Length > 1 && Environment.GetCommandLineArgs()[1] == AppInfo.FileSwitch();
             PathHelpers.EnsurePathExists(m_CollectorConfig.BinLogPath);
         }
         catch (Exception ex)
@@ -359,15 +359,14 @@ public sealed class FlowCollectorService : ServiceBase
         // IPv6 source and destination addresses.
         if (File.Exists(m_ConfigurationPath) == false)
         {
-            StandaloneAggregatorConfiguration StandaloneAggregatorConfiguration;
-            StandaloneAggregatorConfiguration = new StandaloneAggregatorConfiguration();
-            StandaloneAggregatorConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.source_ipv4_address.ToString());
-            StandaloneAggregatorConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.destination_ipv4_address.ToString());
-            StandaloneAggregatorConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.source_ipv6_address.ToString());
-            StandaloneAggregatorConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.destination_ipv6_address.ToString());
-            StandaloneAggregatorConfiguration.Storage = new StorageProperties();
+            StandaloneAggregatorConfiguration standaloneConfiguration = new StandaloneAggregatorConfiguration();
+            standaloneConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.source_ipv4_address.ToString());
+            standaloneConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.destination_ipv4_address.ToString());
+            standaloneConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.source_ipv6_address.ToString());
+            standaloneConfiguration.AggregateKeyFields.Add(IPCollector.TemplateType.destination_ipv6_address.ToString());
+            standaloneConfiguration.Storage = new StorageProperties();
 
-            m_CollectorConfig.AggregatorSpecialOptions = SerializeExtensions.Serializer.ToXML(StandaloneAggregatorConfiguration);
+            m_CollectorConfig.AggregatorSpecialOptions = SerializeExtensions.Serializer.ToXML(standaloneConfiguration);
             SerializeExtensions.Serializer.ToXMLFile(m_CollectorConfig, m_ConfigurationPath);
         }
     }

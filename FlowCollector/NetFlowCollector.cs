@@ -203,8 +203,7 @@ public sealed class NetFlowCollector
 			});
 			thread.Name = StringCache.GetString(888333539);
 			thread.IsBackground = true;
-			Thread thread2 = thread;
-			thread2.Start();
+			thread.Start();
 			running = true;
 			return;
 		}
@@ -215,9 +214,8 @@ public sealed class NetFlowCollector
 		binWriter = new BinaryWriter(binStream);
 		collectors = new List<UdpCollector>();
 		char[] separator = new char[1] { ',' };
-		string[] array = GetConfig().Ports.Split(separator);
-		string[] array2 = array;
-		foreach (string portText in array2)
+		string[] ports = GetConfig().Ports.Split(separator);
+		foreach (string portText in ports)
 		{
 			try
 			{
@@ -328,7 +326,6 @@ public sealed class NetFlowCollector
 								Logger.Exception(StringCache.GetString(888333721), ex3);
 							}
 						}
-						list = null;
 					}
 					catch (Exception ex4)
 					{
@@ -461,8 +458,7 @@ public sealed class NetFlowCollector
 		}
 		fileName = BuildBinFileName();
 		binFileSize = 0L;
-		IPCollector.FlowCollectorConfig.CompressionModeEnum compressionMode = GetConfig().CompressionMode;
-		switch (compressionMode)
+		switch (GetConfig().CompressionMode)
 		{
 		case IPCollector.FlowCollectorConfig.CompressionModeEnum.none:
 			return new FileStream(fileName, FileMode.Append, FileAccess.Write, FileShare.Read);
@@ -476,8 +472,7 @@ public sealed class NetFlowCollector
 		}
 		case IPCollector.FlowCollectorConfig.CompressionModeEnum.gzip:
 		{
-			GZipStream result = new GZipStream(new FileStream(fileName, FileMode.Append, FileAccess.Write, FileShare.Read), CompressionMode.Compress, false);
-			return result;
+			return new GZipStream(new FileStream(fileName, FileMode.Append, FileAccess.Write, FileShare.Read), CompressionMode.Compress, false);
 		}
 		default:
 			return new FileStream(fileName, FileMode.Append, FileAccess.Write, FileShare.Read);
@@ -490,8 +485,7 @@ public sealed class NetFlowCollector
 	/// </summary>
 	private Stream OpenReadStream(string fileName)
 	{
-		IPCollector.FlowCollectorConfig.CompressionModeEnum compressionMode = GetConfig().CompressionMode;
-		switch (compressionMode)
+		switch (GetConfig().CompressionMode)
 		{
 		case IPCollector.FlowCollectorConfig.CompressionModeEnum.none:
 			return new FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Read, FileShare.Read);
@@ -503,8 +497,7 @@ public sealed class NetFlowCollector
 		}
 		case IPCollector.FlowCollectorConfig.CompressionModeEnum.gzip:
 		{
-			GZipStream result = new GZipStream(new FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Read, FileShare.Read), CompressionMode.Decompress, false);
-			return result;
+			return new GZipStream(new FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Read, FileShare.Read), CompressionMode.Decompress, false);
 		}
 		default:
 			return new FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Read, FileShare.Read);

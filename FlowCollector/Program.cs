@@ -25,8 +25,7 @@ static class Program
                 FlowCollectorService startupParams = new FlowCollectorService( runAs );
                 startupParams.RunConsole();
 
-                int t = 1;
-                while ( t > 0 && !startupParams.flowStorage.IsCollectorTerminated )
+                while ( !startupParams.flowStorage.IsCollectorTerminated )
                     Thread.Sleep( 10 );
 
                 startupParams.Stop();

@@ -296,10 +296,9 @@ internal sealed class RegistrationWizardForm : Form
   {
     OpenFileDialog openFileDialog = new OpenFileDialog();
     openFileDialog.Filter = Messages.GetMessage13();
-    OpenFileDialog openFileDialog1 = openFileDialog;
-    if (openFileDialog1.ShowDialog((IWin32Window)this) != DialogResult.OK)
+    if (openFileDialog.ShowDialog(this) != DialogResult.OK)
       return;
-    this.filePathTextBox.Text = openFileDialog1.FileName;
+    this.filePathTextBox.Text = openFileDialog.FileName;
   }
 
   protected override void Dispose(bool disposing)
