@@ -157,25 +157,25 @@ public sealed class NetFlowCollector
 						using (Stream stream = OpenReadStream(item))
 						{
 							BinaryReader binaryReader = new BinaryReader(stream);
-							int num = 0;
+							int packetCount = 0;
 							DateTime now = DateTime.Now;
 							try
 							{
 								while (true)
 								{
-									num++;
+									packetCount++;
 									// A read past the end throws EndOfStreamException, which is
-									// the normal way the loop ends at the end of a file; num then
+									// the normal way the loop ends at the end of a file; packetCount then
 									// counts one attempt more than the packets read.
 									int count = binaryReader.ReadInt32();
 									byte[] ip = binaryReader.ReadBytes(count);
-									int num2 = binaryReader.ReadInt32();
-									byte[] array = binaryReader.ReadBytes(num2);
-									if (array == null)
+									int length = binaryReader.ReadInt32();
+									byte[] data = binaryReader.ReadBytes(length);
+									if (data == null)
 									{
 										break;
 									}
-									ParsePacket(array, num2, new IPAddress(ip), storage);
+									ParsePacket(data, length, new IPAddress(ip), storage);
 									// Replay slows down once storage holds more than ten times
 									// MaxRecordsInBuffer, e.g. 50000 records for a buffer of 5000,
 									// sleeping a second per packet until consumers drain it.
@@ -193,7 +193,7 @@ public sealed class NetFlowCollector
 							{
 								Logger.Exception(ex);
 							}
-							Logger.Info(string.Format(StringCache.GetString(888333582), item, DateTime.Now - now, num));
+							Logger.Info(string.Format(StringCache.GetString(888333582), item, DateTime.Now - now, packetCount));
 						}
 					}
 				}
@@ -225,19 +225,19 @@ public sealed class NetFlowCollector
 				{
 					try
 					{
-						IPEndPoint iPEndPoint = (IPEndPoint)packet.RemoteEndPoint;
-						byte[] addressBytes = iPEndPoint.Address.GetAddressBytes();
+						IPEndPoint exporter = (IPEndPoint)packet.RemoteEndPoint;
+						byte[] addressBytes = exporter.Address.GetAddressBytes();
 						// The first packet from an address not ignored and not yet seen adds it to
 						// the configured sources as inactive and raises statusChanged once; packets are
 						// handled side by side, so the lock keeps a second one from adding it again.
 						lock (knownSources)
-						if (!IgnoredAddresses.Contains(iPEndPoint.Address) && !knownSources.Contains(iPEndPoint.Address))
+						if (!IgnoredAddresses.Contains(exporter.Address) && !knownSources.Contains(exporter.Address))
 						{
-							Logger.Status(string.Format(StringCache.GetString(888333328), iPEndPoint.Address));
-							knownSources.Add(iPEndPoint.Address);
+							Logger.Status(string.Format(StringCache.GetString(888333328), exporter.Address));
+							knownSources.Add(exporter.Address);
 							List<IPCollector.FlowSource> flowSources = GetConfig().FlowSources;
 							IPCollector.FlowSource flowSource = new IPCollector.FlowSource();
-							flowSource.Address = iPEndPoint.Address.ToString();
+							flowSource.Address = exporter.Address.ToString();
 							flowSource.Description = string.Empty;
 							flowSource.IsActive = false;
 							flowSources.Add(flowSource);
@@ -270,9 +270,9 @@ public sealed class NetFlowCollector
 									binWriter.Write(packet.Data, 0, packet.DataLength);
 								}
 							}
-							catch (Exception ex2)
+							catch (Exception ex)
 							{
-								Logger.Exception(ex2);
+								Logger.Exception(ex);
 							}
 							try
 							{
@@ -303,7 +303,7 @@ public sealed class NetFlowCollector
 						{
 							Monitor.Exit(obj);
 						}
-						ParsePacket(packet.Data, packet.DataLength, iPEndPoint.Address, storage);
+						ParsePacket(packet.Data, packet.DataLength, exporter.Address, storage);
 						// Only the record aggregator streams text to clients; the broadcaster is
 						// created only for that type, and is null when it could not start.
 						if (GetConfig().AggregateType != IPCollector.FlowCollectorConfig.AggregatorTypeEnum.RecordAggregator || broadcaster == null)
@@ -321,15 +321,15 @@ public sealed class NetFlowCollector
 									broadcaster.Broadcast(value);
 								}
 							}
-							catch (Exception ex3)
+							catch (Exception ex)
 							{
-								Logger.Exception(StringCache.GetString(888333721), ex3);
+								Logger.Exception(StringCache.GetString(888333721), ex);
 							}
 						}
 					}
-					catch (Exception ex4)
+					catch (Exception ex)
 					{
-						Logger.Exception(StringCache.GetString(888333639), ex4);
+						Logger.Exception(StringCache.GetString(888333639), ex);
 					}
 				});
 				collectors.Add(collector);
@@ -339,23 +339,23 @@ public sealed class NetFlowCollector
 				Logger.CriticalError<string>(StringCache.GetString(888333567), portText, ex.Message);
 			}
 		}
-		List<string> list4 = new List<string>();
+		List<string> listeningPorts = new List<string>();
 		foreach (UdpCollector item in collectors)
 		{
 			try
 			{
 				item.Start();
-				list4.Add(item.GetPort().ToString());
+				listeningPorts.Add(item.GetPort().ToString());
 			}
-			catch (Exception ex4)
+			catch (Exception ex)
 			{
-				Logger.CriticalError<string>(StringCache.GetString(888333567), item.GetPort().ToString(), ex4.Message);
+				Logger.CriticalError<string>(StringCache.GetString(888333567), item.GetPort().ToString(), ex.Message);
 			}
 		}
 		running = true;
-		Logger.Status<string>(StringCache.GetString(888333478), string.Join(StringCache.GetString(888333423), list4.ToArray()));
+		Logger.Status<string>(StringCache.GetString(888333478), string.Join(StringCache.GetString(888333423), listeningPorts.ToArray()));
 		// With no port listening there is nothing to collect, so the application exits.
-		if (list4.Count == 0)
+		if (listeningPorts.Count == 0)
 		{
 			Application.Exit();
 		}
