@@ -40,9 +40,9 @@ public abstract class CollectorBase
 		return this.logger;
 	}
 
-	public void SetLogger(Logger vData)
+	public void SetLogger(Logger logger)
 	{
-		this.logger = vData;
+		this.logger = logger;
 	}
 
 	/// <summary>

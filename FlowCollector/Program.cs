@@ -22,13 +22,13 @@ static class Program
             {
                 // A switch without a name runs the default one.
                 runAs = args.Length > 1 ? args[1] : AppInfo.DefaultServiceName();
-                FlowCollectorService startupParams = new FlowCollectorService( runAs );
-                startupParams.RunConsole();
+                FlowCollectorService service = new FlowCollectorService( runAs );
+                service.RunConsole();
 
-                while ( !startupParams.flowStorage.IsCollectorTerminated )
+                while ( !service.flowStorage.IsCollectorTerminated )
                     Thread.Sleep( 10 );
 
-                startupParams.Stop();
+                service.Stop();
             }
             else if ( runAs == AppInfo.RegistrationSwitch() )
                 // No encrypted public key ships, so every licence verification in the wizard refuses.

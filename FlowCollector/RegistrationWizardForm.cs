@@ -192,7 +192,7 @@ internal sealed class RegistrationWizardForm : Form
     }
   }
 
-  private void FormCheck_ServerCheckTextChanged(object sender, EventArgs e)
+  private void UserInfo_TextChanged(object sender, EventArgs e)
   {
     // Only emptiness is tested, with no trimming or format check.
     this.wzInit.NextEnabled = this.nameTextBox.Text != string.Empty && this.emailTextBox.Text != string.Empty;
@@ -201,7 +201,7 @@ internal sealed class RegistrationWizardForm : Form
   /// <summary>
   /// Lets the page-switch handler re-check Next after it pre-fills the name.
   /// </summary>
-  private void FormCheck_ServerCheckTextChanged() => this.FormCheck_ServerCheckTextChanged(null, EventArgs.Empty);
+  private void UserInfo_TextChanged() => this.UserInfo_TextChanged(null, EventArgs.Empty);
 
   public void ShowRegistryDetails(LicenseValidator license)
   {
@@ -406,7 +406,7 @@ internal sealed class RegistrationWizardForm : Form
         this.nameTextBox.Text = Environment.UserName;
         this.nameTextBox.SelectAll();
         this.nameTextBox.Focus();
-        this.FormCheck_ServerCheckTextChanged();
+        this.UserInfo_TextChanged();
       }
     });
     this.pageStart.BackVisible = enumOverrideBoolean.False;
@@ -590,7 +590,7 @@ internal sealed class RegistrationWizardForm : Form
     this.emailLabel.Name = StringCache.GetString(888336526);
     resources.ApplyResources(this.emailTextBox, StringCache.GetString(888336541));
     this.emailTextBox.Name = StringCache.GetString(888336541);
-    this.emailTextBox.TextChanged += new EventHandler(this.FormCheck_ServerCheckTextChanged);
+    this.emailTextBox.TextChanged += new EventHandler(this.UserInfo_TextChanged);
     resources.ApplyResources(this.phoneLabel, StringCache.GetString(888336556));
     this.phoneLabel.Name = StringCache.GetString(888336556);
     resources.ApplyResources(this.phoneTextBox, StringCache.GetString(888336573));
@@ -601,7 +601,7 @@ internal sealed class RegistrationWizardForm : Form
     this.nameLabel.Name = StringCache.GetString(888336478);
     resources.ApplyResources(this.nameTextBox, StringCache.GetString(888336493));
     this.nameTextBox.Name = StringCache.GetString(888336493);
-    this.nameTextBox.TextChanged += new EventHandler(this.FormCheck_ServerCheckTextChanged);
+    this.nameTextBox.TextChanged += new EventHandler(this.UserInfo_TextChanged);
     resources.ApplyResources(this.companyLabel, StringCache.GetString(888336508));
     this.companyLabel.Name = StringCache.GetString(888336508);
     resources.ApplyResources(this.serialLabel, StringCache.GetString(888336396));
