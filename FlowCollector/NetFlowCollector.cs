@@ -57,15 +57,15 @@ public sealed class NetFlowCollector
 	{
 		// Lock-free add: retries the compare-exchange until no other thread changed the handler
 		// list in between.
-		EventHandler eventHandler = statusChanged;
-		EventHandler eventHandler2;
+		EventHandler current = statusChanged;
+		EventHandler expected;
 		do
 		{
-			eventHandler2 = eventHandler;
-			EventHandler value = (EventHandler)Delegate.Combine(eventHandler2, handler);
-			eventHandler = Interlocked.CompareExchange(ref statusChanged, value, eventHandler2);
+			expected = current;
+			EventHandler value = (EventHandler)Delegate.Combine(expected, handler);
+			current = Interlocked.CompareExchange(ref statusChanged, value, expected);
 		}
-		while (eventHandler != eventHandler2);
+		while (current != expected);
 	}
 
 	/// <summary>
@@ -73,15 +73,15 @@ public sealed class NetFlowCollector
 	/// </summary>
 	public void UnsubscribeStatusChanged(EventHandler handler)
 	{
-		EventHandler eventHandler = statusChanged;
-		EventHandler eventHandler2;
+		EventHandler current = statusChanged;
+		EventHandler expected;
 		do
 		{
-			eventHandler2 = eventHandler;
-			EventHandler value = (EventHandler)Delegate.Remove(eventHandler2, handler);
-			eventHandler = Interlocked.CompareExchange(ref statusChanged, value, eventHandler2);
+			expected = current;
+			EventHandler value = (EventHandler)Delegate.Remove(expected, handler);
+			current = Interlocked.CompareExchange(ref statusChanged, value, expected);
 		}
-		while (eventHandler != eventHandler2);
+		while (current != expected);
 	}
 
 	private string GetServiceId()

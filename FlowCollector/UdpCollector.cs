@@ -19,30 +19,30 @@ public sealed class UdpCollector : UDPServer
 
     public void AddReceivedHandler(PacketHandler func)
     {
-        PacketHandler handler2;
+        PacketHandler expected;
         // Lock-free add: if another thread swaps the chain between the read and the
         // CompareExchange, the loop retries on the newer chain, so neither change is lost.
-        PacketHandler handler = this.receivedHandler;
+        PacketHandler current = this.receivedHandler;
         do
         {
-            handler2 = handler;
-            PacketHandler value = (PacketHandler) Delegate.Combine(handler2, func);
-            handler = Interlocked.CompareExchange<PacketHandler>(ref this.receivedHandler, value, handler2);
+            expected = current;
+            PacketHandler value = (PacketHandler) Delegate.Combine(expected, func);
+            current = Interlocked.CompareExchange<PacketHandler>(ref this.receivedHandler, value, expected);
         }
-        while ((object) handler != (object) handler2);
+        while ((object) current != (object) expected);
     }
 
     public void AddSentHandler(PacketSentHandler func)
     {
-        PacketSentHandler handler2;
-        PacketSentHandler handler = this.sentHandler;
+        PacketSentHandler expected;
+        PacketSentHandler current = this.sentHandler;
         do
         {
-            handler2 = handler;
-            PacketSentHandler value = (PacketSentHandler) Delegate.Combine(handler2, func);
-            handler = Interlocked.CompareExchange<PacketSentHandler>(ref this.sentHandler, value, handler2);
+            expected = current;
+            PacketSentHandler value = (PacketSentHandler) Delegate.Combine(expected, func);
+            current = Interlocked.CompareExchange<PacketSentHandler>(ref this.sentHandler, value, expected);
         }
-        while ((object) handler != (object) handler2);
+        while ((object) current != (object) expected);
     }
 
     /// <summary>
@@ -51,28 +51,28 @@ public sealed class UdpCollector : UDPServer
     /// </summary>
     public void RemoveReceivedHandler(PacketHandler func)
     {
-        PacketHandler handler2;
-        PacketHandler handler = this.receivedHandler;
+        PacketHandler expected;
+        PacketHandler current = this.receivedHandler;
         do
         {
-            handler2 = handler;
-            PacketHandler value = (PacketHandler) Delegate.Remove(handler2, func);
-            handler = Interlocked.CompareExchange<PacketHandler>(ref this.receivedHandler, value, handler2);
+            expected = current;
+            PacketHandler value = (PacketHandler) Delegate.Remove(expected, func);
+            current = Interlocked.CompareExchange<PacketHandler>(ref this.receivedHandler, value, expected);
         }
-        while ((object) handler != (object) handler2);
+        while ((object) current != (object) expected);
     }
 
     public void RemoveSentHandler(PacketSentHandler func)
     {
-        PacketSentHandler handler2;
-        PacketSentHandler handler = this.sentHandler;
+        PacketSentHandler expected;
+        PacketSentHandler current = this.sentHandler;
         do
         {
-            handler2 = handler;
-            PacketSentHandler value = (PacketSentHandler) Delegate.Remove(handler2, func);
-            handler = Interlocked.CompareExchange<PacketSentHandler>(ref this.sentHandler, value, handler2);
+            expected = current;
+            PacketSentHandler value = (PacketSentHandler) Delegate.Remove(expected, func);
+            current = Interlocked.CompareExchange<PacketSentHandler>(ref this.sentHandler, value, expected);
         }
-        while ((object) handler != (object) handler2);
+        while ((object) current != (object) expected);
     }
 
     protected override void PacketReceived(UDPPacketBuffer buffer)
