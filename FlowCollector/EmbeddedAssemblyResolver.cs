@@ -21,13 +21,13 @@ internal static class EmbeddedAssemblyResolver
     private static Assembly OnRefAssemblyResolve(object sender, ResolveEventArgs args)
     {
         InitializeRefAssemblyMap();
-        LazyAssembly injector;
+        LazyAssembly lazyAssembly;
         // Unknown names, and requests that do not come from this assembly, return null.
-        if (!_map.TryGetValue(args.Name, out injector))
+        if (!_map.TryGetValue(args.Name, out lazyAssembly))
         {
             return null;
         }
-        return (IsRefAssemblyRequest() ? injector.GetAssembly() : null);
+        return (IsRefAssemblyRequest() ? lazyAssembly.GetAssembly() : null);
     }
 
     /// <summary>
@@ -49,10 +49,10 @@ internal static class EmbeddedAssemblyResolver
                     for (int i = 0; i != entries.Length; i++)
                     {
                         string[] parts = entries[i].Split(new char[] { '|' });
-                        LazyAssembly injector = new LazyAssembly(parts[0]);
+                        LazyAssembly lazyAssembly = new LazyAssembly(parts[0]);
                         for (int j = 1; j != parts.Length; j++)
                         {
-                            map.Add(parts[j], injector);
+                            map.Add(parts[j], lazyAssembly);
                         }
                     }
                     _map = map;
