@@ -43,7 +43,7 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			if (this.validityWindowStore.Reload(sqlConnection) > 0)
+			if (this.startupValidator.Reload(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338476));
 			}
@@ -51,15 +51,15 @@ public sealed class FlowUsageTracker
 			{
 				throw new Exception(StringCache.GetString(888338906));
 			}
-			if (this.agentList.Reload(sqlConnection) > 0)
+			if (this.deviceChecker.Reload(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338829));
 			}
-			if (this.assignmentList.LoadEntries(sqlConnection) > 0)
+			if (this.usageAggregator.LoadEntries(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338758));
 			}
-			if (this.interfaceMaps.LoadInterfaceMaps(sqlConnection) > 0)
+			if (this.recordCounter.LoadInterfaceMaps(sqlConnection) > 0)
 			{
 				throw new Exception(StringCache.GetString(888338694));
 			}
@@ -173,24 +173,24 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			validity = this.validityWindowStore.FindBlock(srcIp, srcPort, flowCaptureTime);
+			validity = this.startupValidator.FindBlock(srcIp, srcPort, flowCaptureTime);
 			if (validity != null)
 			{
 				windowId = validity.Id;
 				priority = validity.Priority;
-				contractId = this.interfaceMaps.GetInputIndex(dstPort);
-				portGroup = this.interfaceMaps.GetOutputIndex(dstPort);
+				contractId = this.recordCounter.GetInputIndex(dstPort);
+				portGroup = this.recordCounter.GetOutputIndex(dstPort);
 				usageId = 0;
 				key = string.Empty;
 				try
 				{
 					description = this.recordStore.GetDescription(this.recordStore.GetLatestValue(contractId, priority));
-					agentId = this.agentList.FindOrInsert(description, sqlConnection);
+					agentId = this.deviceChecker.FindOrInsert(description, sqlConnection);
 					bool passed = this.recordStore.HasPassed(contractId, this.recordStore.GetLatestValue(contractId, priority));
 					// The version is passed only when the latest contract value has passed.
 					// Otherwise 0 stands for "no version", and the same convention appears in the
 					// key.
-					usageId = this.assignmentList.FindOrCreateEntry(windowId, agentId, passed ? validity.GetVersion() : 0, sqlConnection);
+					usageId = this.usageAggregator.FindOrCreateEntry(windowId, agentId, passed ? validity.GetVersion() : 0, sqlConnection);
 					if (usageId == 0)
 					{
 						return;
@@ -311,7 +311,7 @@ public sealed class FlowUsageTracker
 		int activeContract = -1;
 		int priceVersion = 0;
 		List<FlowRecord2> entries = null;
-		List<RateRule> rules = null;
+		List<FlowCounters> rules = null;
 		SortedList<DateTime, int> byStart = new SortedList<DateTime, int>();
 		int hour = flowCaptureTime.Hour;
 		short timeBand = this.timeBandResolver.GetDayType(flowCaptureTime, portGroup);
@@ -347,7 +347,7 @@ public sealed class FlowUsageTracker
 			rules = this.rateRuleStore.GetGroup(activeContract);
 			if (rules != null)
 			{
-				foreach (RateRule rule in rules)
+				foreach (FlowCounters rule in rules)
 				{
 					// The hour window includes both ends. For example, a rule spanning 8 to 17
 					// matches captures from 08:00 up to 17:59.
@@ -498,7 +498,7 @@ public sealed class FlowUsageTracker
 							{
 								this.trafficCounters.RemoveAt(j--);
 							}
-							this.assignmentList.RemoveEntry(keyValuePair.Key, keyValuePair.Value);
+							this.usageAggregator.RemoveEntry(keyValuePair.Key, keyValuePair.Value);
 						}
 					}
 				}
@@ -552,9 +552,9 @@ public sealed class FlowUsageTracker
 		try
 		{
 			sqlConnection.Open();
-			if (this.validityWindowStore.Reload(sqlConnection) > 0)
+			if (this.startupValidator.Reload(sqlConnection) > 0)
 			{
-				Exception ex = this.validityWindowStore.lastError;
+				Exception ex = this.startupValidator.lastError;
 				if (ex != null)
 				{
 					throw new Exception(string.Format(StringCache.GetString(888325407), ex.Message, ex.TargetSite.Module.Name, ex.TargetSite.Name));
@@ -567,11 +567,11 @@ public sealed class FlowUsageTracker
 				{
 					throw new Exception(StringCache.GetString(888325886));
 				}
-				if (this.agentList.Reload(sqlConnection) > 0)
+				if (this.deviceChecker.Reload(sqlConnection) > 0)
 				{
 					throw new Exception(StringCache.GetString(888325796));
 				}
-				if (this.assignmentList.LoadEntries(sqlConnection) > 0)
+				if (this.usageAggregator.LoadEntries(sqlConnection) > 0)
 				{
 					throw new Exception(StringCache.GetString(888325712));
 				}
@@ -610,17 +610,17 @@ public sealed class FlowUsageTracker
 
 	private List<UsageLimit> usageLimits = new List<UsageLimit>();
 
-	private ValidityWindowStore validityWindowStore = new ValidityWindowStore();
+	private StartupValidator startupValidator = new StartupValidator();
 
 	private RecordStore recordStore = new RecordStore();
 
-	private AgentList agentList = new AgentList();
+	private DeviceChecker deviceChecker = new DeviceChecker();
 
-	private AssignmentList assignmentList = new AssignmentList();
+	private UsageAggregator usageAggregator = new UsageAggregator();
 
 	private MonthlyBuilder monthlyBuilder = new MonthlyBuilder();
 
-	private InterfaceMaps interfaceMaps = new InterfaceMaps();
+	private RecordCounter recordCounter = new RecordCounter();
 
 	private FlowLoader flowLoader = new FlowLoader();
 

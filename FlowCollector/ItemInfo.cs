@@ -1,6 +1,6 @@
 /// <summary>
 /// Immutable record: one row of dbo.Agent (ID, Name, Rank, Direction, Active, MaxRecords), as
-/// AgentList reads it.
+/// DeviceChecker reads it.
 /// </summary>
 public sealed class ItemInfo
 {

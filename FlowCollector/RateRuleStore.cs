@@ -6,7 +6,7 @@ using System.Data.SqlClient;
 /// </summary>
 public sealed class RateRuleStore
 {
-    private SortedList<int, List<RateRule>> _profileList = new SortedList<int, List<RateRule>>();
+    private SortedList<int, List<FlowCounters>> _profileList = new SortedList<int, List<FlowCounters>>();
 
     public RateRuleStore()
     {
@@ -17,8 +17,8 @@ public sealed class RateRuleStore
         SqlDataReader reader = null;
         string sp = "[FlowCollector].[siGetProtocolProfiles]";
         int ProfileID = 0;
-        List<RateRule> items = null;
-        RateRule limit = null;
+        List<FlowCounters> items = null;
+        FlowCounters limit = null;
 
         try
         {
@@ -34,7 +34,7 @@ public sealed class RateRuleStore
                 ProfileID = reader.GetInt32(0);
                 // Columns must be an int, three tinyints and a decimal, in that order. Any other
                 // type throws and LoadGroups returns 1.
-                limit = new RateRule(
+                limit = new FlowCounters(
                     ProfileID,
                     reader.GetByte(1),
                     reader.GetByte(2),
@@ -47,7 +47,7 @@ public sealed class RateRuleStore
                 }
                 else
                 {
-                    items = new List<RateRule>();
+                    items = new List<FlowCounters>();
                     items.Add(limit);
                     _profileList.Add(ProfileID, items);
                 }
@@ -70,9 +70,9 @@ public sealed class RateRuleStore
     /// Returns a set of profile priorities for a given profile ID
     /// Returns null if the profile does not exist
     /// </summary>
-    public List<RateRule> GetGroup(int ProfileID)
+    public List<FlowCounters> GetGroup(int ProfileID)
     {
-        List<RateRule> items = null;
+        List<FlowCounters> items = null;
 
         _profileList.TryGetValue(ProfileID, out items);
         return items;

@@ -4,7 +4,7 @@ using System;
 /// Immutable rate rule of a profile: its rate on a day type from one hour to another. Day type and
 /// hours are single bytes (0–255); the rate is decimal so it is not limited by int range.
 /// </summary>
-public sealed class RateRule
+public sealed class FlowCounters
 {
 
     private int m_profileId;
@@ -13,7 +13,7 @@ public sealed class RateRule
     private byte m_toHour;
     private decimal m_rate;
 
-    public RateRule(int ProfileId, byte DayType, byte FromHour, byte ToHour, decimal Rate)
+    public FlowCounters(int ProfileId, byte DayType, byte FromHour, byte ToHour, decimal Rate)
     {
         m_profileId = ProfileId;
         m_dayType = DayType;

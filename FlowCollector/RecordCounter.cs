@@ -52,13 +52,13 @@ public struct ByteSequence
     }
 }
 
-public sealed class InterfaceMaps
+public sealed class RecordCounter
 {
 
     private SortedList<int, int> cacheIN = new SortedList<int, int>();
     private SortedList<int, int> cacheOUT = new SortedList<int, int>();
 
-    public InterfaceMaps()
+    public RecordCounter()
     {
     }
 

@@ -6,7 +6,7 @@ using System.Data.SqlClient;
 /// <summary>
 /// Keeps an in-memory copy of the agent rows returned by the stored procedure.
 /// </summary>
-public sealed class AgentList
+public sealed class DeviceChecker
 {
     private List<ItemInfo> items = new List<ItemInfo>();
 

@@ -7,7 +7,7 @@ using System.Data.SqlClient;
 /// Holds validity windows keyed by the exact IPv4 address from column 5, loaded for the current
 /// filter name.
 /// </summary>
-public sealed class ValidityWindowStore
+public sealed class StartupValidator
 {
     public Exception lastError;
     private SortedList<uint, List<ValidityWindow>> blocks = new SortedList<uint, List<ValidityWindow>>();

@@ -3,7 +3,7 @@ using System;
 /// <summary>
 /// Immutable record of one collector assignment, as pCollectorLoadScheduledTimes lists it.
 /// </summary>
-public sealed class CollectorAssignment
+public sealed class OrderRecord
 {
     private int assignmentId;
     private int collectorId;
@@ -15,7 +15,7 @@ public sealed class CollectorAssignment
     private decimal factor;
 
     //constructor
-    public CollectorAssignment(int id, int collectorId, int collectorGroupId, DateTime startDate, DateTime endDate, string weekDays,
+    public OrderRecord(int id, int collectorId, int collectorGroupId, DateTime startDate, DateTime endDate, string weekDays,
                         int exporterId, decimal factor)
     {
         assignmentId = id;

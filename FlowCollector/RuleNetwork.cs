@@ -5,25 +5,25 @@ using System;
 /// negative.
 /// </summary>
 [Serializable]
-public sealed class AddressRange : IComparable
+public sealed class RuleNetwork : IComparable
 {
   private long fromIp;
   private long toIp;
   private string description;
 
-  public AddressRange(long fromIp, long toIp)
+  public RuleNetwork(long fromIp, long toIp)
   {
     this.fromIp = fromIp;
     this.toIp = toIp;
   }
 
-  public AddressRange(string strFromIp, string strToIp)
+  public RuleNetwork(string strFromIp, string strToIp)
   {
     this.fromIp = IpNetworkProcessor.IP2Int(strFromIp);
     this.toIp = IpNetworkProcessor.IP2Int(strToIp);
   }
 
-  public AddressRange(string iPNetwork)
+  public RuleNetwork(string iPNetwork)
   {
     uint from;
     uint to;
@@ -65,7 +65,7 @@ public sealed class AddressRange : IComparable
   {
     // Throws InvalidCastException for any other type and NullReferenceException for null. Equal
     // starts compare as 0.
-    AddressRange other = (AddressRange) obj;
+    RuleNetwork other = (RuleNetwork) obj;
     return this.fromIp.CompareTo(other.GetFromIp());
   }
 }

@@ -9,17 +9,17 @@ using QuataRo.FlowCollector;
 /// <summary>
 /// Connect to the database and retrieve the collector assigned to each collector instance
 /// </summary>
-public sealed class AssignmentList
+public sealed class UsageAggregator
 {
     /// <summary>
     /// The list of assigned collectors, sorted by collector id
     /// </summary>
-    SortedList<int, List<CollectorAssignment>> assignedCollectors = new SortedList<int, List<CollectorAssignment>>();
+    SortedList<int, List<OrderRecord>> assignedCollectors = new SortedList<int, List<OrderRecord>>();
 
     /// <summary>
     /// Exposed constructor
     /// </summary>
-    public AssignmentList()
+    public UsageAggregator()
     {
     }
 
@@ -29,7 +29,7 @@ public sealed class AssignmentList
     public int LoadEntries( SqlConnection connection )
     {
         int colId = -1;
-        List<CollectorAssignment> colList = null;
+        List<OrderRecord> colList = null;
         int errorCode = 0;
 
         // lock the list so other treads which use it won't attempt to use an in-construction version
@@ -74,12 +74,12 @@ public sealed class AssignmentList
                             if ( assignedCollectors.TryGetValue( colId, out colList ) )
                             {
                                 // if there is a list for the same collector id, add the current object to it
-                                colList.Add( new CollectorAssignment( dar.GetInt32( 0 ), colId, dar.GetInt32( 2 ), startDate, endDate, dar.GetString( 5 ), exporterId, dar.GetDecimal( 7 ) ) );
+                                colList.Add( new OrderRecord( dar.GetInt32( 0 ), colId, dar.GetInt32( 2 ), startDate, endDate, dar.GetString( 5 ), exporterId, dar.GetDecimal( 7 ) ) );
                             }
                             else
                             {
-                                colList = new List<CollectorAssignment>();
-                                colList.Add( new CollectorAssignment( dar.GetInt32( 0 ), colId, dar.GetInt32( 2 ), startDate, endDate, dar.GetString( 5 ), exporterId, dar.GetDecimal( 7 ) ) );
+                                colList = new List<OrderRecord>();
+                                colList.Add( new OrderRecord( dar.GetInt32( 0 ), colId, dar.GetInt32( 2 ), startDate, endDate, dar.GetString( 5 ), exporterId, dar.GetDecimal( 7 ) ) );
                                 // else create a new one
                                 assignedCollectors.Add( colId, colList );
                             }
@@ -104,13 +104,13 @@ public sealed class AssignmentList
     public int FindOrCreateEntry( int colId, int colGroupId, int expId, SqlConnection connection )
     {
         int retVal = -1;
-        List<CollectorAssignment> cgl = null;
+        List<OrderRecord> cgl = null;
 
         // under the lock that LoadEntries and RemoveEntry take, so the list never changes under this search
         lock ( assignedCollectors )
         {
             if ( assignedCollectors.TryGetValue( colId, out cgl ) )
-                foreach ( CollectorAssignment col in cgl )
+                foreach ( OrderRecord col in cgl )
                     if ( col.GetCollectorGroupId() == colGroupId )
                         if ( col.GetExporterId() == expId )
                         {
@@ -144,12 +144,12 @@ public sealed class AssignmentList
 
                     if ( assignedCollectors.TryGetValue( colId, out cgl ) )
                     {
-                        cgl.Add( new CollectorAssignment( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
+                        cgl.Add( new OrderRecord( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
                     }
                     else
                     {
-                        cgl = new List<CollectorAssignment>();
-                        cgl.Add( new CollectorAssignment( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
+                        cgl = new List<OrderRecord>();
+                        cgl.Add( new OrderRecord( retVal, colId, colGroupId, new DateTime( 1900, 1, 1, 0, 0, 0 ), new DateTime( 3000, 1, 1, 0, 0, 0 ), "1111111", expId, 1 ) );
                         // else create a new one
                         assignedCollectors.Add( colId, cgl );
                     }
@@ -166,8 +166,8 @@ public sealed class AssignmentList
     }
     public void RemoveEntry( int colId, int assignmentId )
     {
-        CollectorAssignment cg;
-        List<CollectorAssignment> colList = null;
+        OrderRecord cg;
+        List<OrderRecord> colList = null;
         int index = 0;
         lock ( assignedCollectors )
         {
