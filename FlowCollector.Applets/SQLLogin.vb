@@ -131,7 +131,7 @@ Public Class SQLLogin
             ' the key exists but has no default value, "en" is used.
             Using key As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\QuataRo\Tariscope", False)
                 Dim culture As String = key.GetValue(String.Empty, "en", RegistryValueOptions.None).ToString()
-                MyServices.GetInstance().ChangeUICulture(culture)
+                My.Application.ChangeUICulture(culture)
             End Using
         Catch
         End Try
