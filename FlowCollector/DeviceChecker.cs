@@ -13,7 +13,7 @@ public sealed class DeviceChecker
     public int Reload(SqlConnection conn)
     {
         string cmdText = "dbo.Procedure_FS_GetAgentList";
-        int num = 0;
+        int result = 0;
         // The list is cleared first, so a read that fails partway leaves only the rows read so
         // far. The method returns 1 in that case and 0 on success.
         lock (this.items)
@@ -33,9 +33,9 @@ public sealed class DeviceChecker
             }
             catch
             {
-                num = 1;
+                result = 1;
             }
-            return num;
+            return result;
         }
     }
 

@@ -140,10 +140,10 @@ public sealed class FlowAggregator : CollectorBase
 							};
 							// Only DST_BYTES and SRC_BYTES are summed into the first stored
 							// record; its other fields keep the first record's values.
-							if (buffer.TryGetValue(key, out var value2))
+							if (buffer.TryGetValue(key, out var stored))
 							{
-								AggregateProcessor.TryAggregateField(value2.Fields, item.Fields, TemplateType.DST_BYTES, AggregationType.Sum);
-								AggregateProcessor.TryAggregateField(value2.Fields, item.Fields, TemplateType.SRC_BYTES, AggregationType.Sum);
+								AggregateProcessor.TryAggregateField(stored.Fields, item.Fields, TemplateType.DST_BYTES, AggregationType.Sum);
+								AggregateProcessor.TryAggregateField(stored.Fields, item.Fields, TemplateType.SRC_BYTES, AggregationType.Sum);
 								continue;
 							}
 							buffer.Add(key, item);
@@ -343,11 +343,11 @@ public sealed class FlowAggregator : CollectorBase
 						// relies on enum order.
 						parameters["@useFullTimePeriod"].Value = aggregatorConfig.AggregateTime > AggregateTimeModeEnum.Exact;
 						parameters["@recordDate"].Value = item.Key.timestamp;
-						int num = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.sourceAddress));
-						int num2 = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.destinationAddress));
-						parameters["@From_IP"].Value = num;
+						int sourceIp = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.sourceAddress));
+						int destinationIp = NetworkConverter.BytesToInt32(BitConverter.GetBytes(item.Key.destinationAddress));
+						parameters["@From_IP"].Value = sourceIp;
 						parameters["@From_Port"].Value = item.Key.sourcePort;
-						parameters["@To_IP"].Value = num2;
+						parameters["@To_IP"].Value = destinationIp;
 						parameters["@To_Port"].Value = item.Key.destinationPort;
 						parameters["@Bytes"].Value = flowRecord.outBytes;
 						parameters["@Protocol_ID"].Value = item.Key.protocol;
@@ -362,9 +362,9 @@ public sealed class FlowAggregator : CollectorBase
 						{
 							// The parameters are reused, so the swap has to come after the first
 							// execute.
-							parameters["@To_IP"].Value = num;
+							parameters["@To_IP"].Value = sourceIp;
 							parameters["@To_Port"].Value = item.Key.sourcePort;
-							parameters["@From_IP"].Value = num2;
+							parameters["@From_IP"].Value = destinationIp;
 							parameters["@From_Port"].Value = item.Key.destinationPort;
 							parameters["@Bytes"].Value = flowRecord.inBytes;
 							sqlCommand.ExecuteNonQuery();
@@ -524,8 +524,8 @@ public sealed class FlowAggregator : CollectorBase
 			return a.AddTicks(0 - a.Ticks % TimeSpan.TicksPerMinute);
 		case AggregateTimeModeEnum.TenMinutes:
 		{
-			DateTime result2 = a.AddTicks(0 - a.Ticks % TimeSpan.TicksPerMinute);
-			return result2.AddMinutes(0 - a.Minute % 10);
+			DateTime minuteStart = a.AddTicks(0 - a.Ticks % TimeSpan.TicksPerMinute);
+			return minuteStart.AddMinutes(0 - a.Minute % 10);
 		}
 		case AggregateTimeModeEnum.Hourly:
 			return a.AddTicks(0 - a.Ticks % TimeSpan.TicksPerMinute).AddMinutes(0 - a.Minute);

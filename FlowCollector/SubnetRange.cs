@@ -52,13 +52,13 @@ internal sealed class SubnetRange
     {
         int IComparer<SubnetRange>.Compare(SubnetRange x, SubnetRange y)
         {
-            long num = Math.Abs((long) (x.endAddress - x.startAddress));
-            long num2 = Math.Abs((long) (y.endAddress - y.startAddress));
-            if (num > num2)
+            long xSize = Math.Abs((long) (x.endAddress - x.startAddress));
+            long ySize = Math.Abs((long) (y.endAddress - y.startAddress));
+            if (xSize > ySize)
             {
                 return 1;
             }
-            if (num < num2)
+            if (xSize < ySize)
             {
                 return -1;
             }

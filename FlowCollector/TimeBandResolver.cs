@@ -56,22 +56,22 @@ public sealed class TimeBandResolver
     /// </summary>
     public byte GetDayType(System.DateTime dayDate, int serverID)
     {
-        byte num = 0;
+        byte dayType = 0;
         SortedList<System.DateTime, byte> list = null;
         this.table.TryGetValue(serverID, out list);
         if (list == null)
         {
-            return num;
+            return dayType;
         }
-        if (list.TryGetValue(dayDate, out num))
+        if (list.TryGetValue(dayDate, out dayType))
         {
-            return num;
+            return dayType;
         }
         // For example, a date of 5 March in any year also checks 5 March 3000. Year 3000 is not a
         // leap year, so 29 February becomes 28 February.
-        if (list.TryGetValue(dayDate.AddYears(3000 - dayDate.Year), out num))
+        if (list.TryGetValue(dayDate.AddYears(3000 - dayDate.Year), out dayType))
         {
-            return num;
+            return dayType;
         }
         // The weekday comes from the date itself. Saturday gives 2, Sunday gives 3, and any other
         // day gives 1.
